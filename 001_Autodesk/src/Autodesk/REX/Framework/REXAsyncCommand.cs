@@ -5,8 +5,6 @@ using System.Runtime.Remoting;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Ipc;
 
-using Microsoft.VisualStudio.TemplateWizard;
-using EnvDTE;
 using System.Security.Permissions;
 using System.Security.Principal;
 using System.Dynamic;
@@ -124,10 +122,13 @@ namespace Autodesk.REX.Framework
             properties["typeFilterLevel"] = "Full";
             properties["authorizedGroup"] = WindowsIdentity.GetCurrent().Name;
 
+            var providerProperties = new Hashtable();
+            providerProperties["typeFilterLevel"] = "Full";
+
             var channel = new IpcChannel(
                             properties,
-                            new BinaryClientFormatterSinkProvider(properties, null),
-                            new BinaryServerFormatterSinkProvider(properties, null));
+                            new BinaryClientFormatterSinkProvider(providerProperties, null),
+                            new BinaryServerFormatterSinkProvider(providerProperties, null));
 
             ChannelServices.RegisterChannel(channel, false);
 

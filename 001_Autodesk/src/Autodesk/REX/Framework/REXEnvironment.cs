@@ -414,9 +414,9 @@ namespace Autodesk.REX.Framework
             // failed.
             String loadStep = "";
 
-            // Unknown in the context takes the environment's technology. Any other value in the
+            // None in the context takes the environment's technology. Any other value in the
             // context overrides the environment.
-            if (Context.Control.PresentationTechnology == REXPresentationTechnologyType.Unknown)
+            if (Context.Control.PresentationTechnology == REXPresentationTechnologyType.None)
             {
                 Context.Control.PresentationTechnology = this.PresentationTechnology;
             }
@@ -608,11 +608,11 @@ namespace Autodesk.REX.Framework
             {
                 String productname = REXContext.GetObject("REX_ProductName", Context.Product.Data);
 
-                // Unknown and Common products have no product.xml, so they succeed with empty
+                // None and Common products have no product.xml, so they succeed with empty
                 // data.
                 if ((productname == null) || (productname == ""))
                 {
-                    if ((Context.Product.Type == Autodesk.REX.Framework.REXInterfaceType.Unknown) ||
+                    if ((Context.Product.Type == Autodesk.REX.Framework.REXInterfaceType.None) ||
                         (Context.Product.Type == Autodesk.REX.Framework.REXInterfaceType.Common))
                     {
                         return true;
