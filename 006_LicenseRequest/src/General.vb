@@ -59,6 +59,25 @@ Module General
 
     End Function
 
+    ''' <summary>
+    ''' Returns this machine's locking code for the criteria in lLockCriteria (for example &H3010,
+    ''' or &H80 for a USB key) and sets lLockID to the criteria the code was made from. Returns ""
+    ''' when no such code can be had.
+    ''' </summary>
+    Public Function LockingInfo(ByVal lLockCriteria As Integer, ByRef lLockID As UInt32) As String
+        Dim machineID As New SentinelRMSCore.Structs.VLSmachineID
+        Dim lockUsed As Integer
+        Dim lockCode As String = ""
+
+        LockingInfo = ""
+        Status = Obj_RMSDKCore.VLSgetMachineID(lLockCriteria, machineID, lockUsed)
+        If Status <> LS_SUCCESS Then Exit Function
+        Status = Obj_RMSDKCore.VLSmachineIDToLockCode(machineID, lockUsed, lockCode)
+        If Status <> LS_SUCCESS Then Exit Function
+        lLockID = lockUsed
+        LockingInfo = lockCode
+    End Function
+
     Public Sub Initialize()
         ExecutableFilePath = My.Application.Info.DirectoryPath
         ' Adds a trailing backslash so LoadDLL can append a bare file name, e.g. "C:\App" becomes

@@ -3,10 +3,11 @@ Friend Class LicenseRequestForm
     Private Sub cmdWeb_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdWeb.Click
         ' If neither option is checked, no page opens but the libraries are still freed and the
         ' form closes.
+        ' Mono here hands no URL to the desktop's opener, so the opener (xdg-open) is started by name.
         If rbMachine.Checked Then
-            Process.Start("http://www.licensing-vendor.example/licensing/license-request-8.5?code_type=machine&lock_code=" & txtMachine.SelectedText)
+            Process.Start("xdg-open", "http://www.licensing-vendor.example/licensing/license-request-8.5?code_type=machine&lock_code=" & txtMachine.SelectedText)
         ElseIf rbUSB.Checked Then
-            Process.Start("http://www.licensing-vendor.example/licensing/license-request-8.5?code_type=usb&lock_code=" & txtUSB.SelectedText)
+            Process.Start("xdg-open", "http://www.licensing-vendor.example/licensing/license-request-8.5?code_type=usb&lock_code=" & txtUSB.SelectedText)
         End If
 
         FreeLibrary(hlSafeNetdll)
