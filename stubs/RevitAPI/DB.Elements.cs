@@ -139,24 +139,69 @@ namespace Autodesk.Revit.DB
         internal StructuralAsset Copy() { return (StructuralAsset)MemberwiseClone(); }
     }
 
+    // A property set keeps its asset; the asset's values also show as its PHY_MATERIAL_PARAM_* parameters,
+    // and what is set on those parameters comes back in GetStructuralAsset.
     public partial class PropertySetElement : Element
     {
         private StructuralAsset asset;
 
+        private static readonly BuiltInParameter[][] Vectors =
+        {
+            new[] { BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD1, BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD2, BuiltInParameter.PHY_MATERIAL_PARAM_YOUNG_MOD3 },
+            new[] { BuiltInParameter.PHY_MATERIAL_PARAM_POISSON_MOD1, BuiltInParameter.PHY_MATERIAL_PARAM_POISSON_MOD2, BuiltInParameter.PHY_MATERIAL_PARAM_POISSON_MOD3 },
+            new[] { BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD1, BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD2, BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_MOD3 },
+            new[] { BuiltInParameter.PHY_MATERIAL_PARAM_EXP_COEFF1, BuiltInParameter.PHY_MATERIAL_PARAM_EXP_COEFF2, BuiltInParameter.PHY_MATERIAL_PARAM_EXP_COEFF3 },
+        };
+
+        private static XYZ[] VectorsOf(StructuralAsset a) { return new[] { a.YoungModulus, a.PoissonRatio, a.ShearModulus, a.ThermalExpansionCoefficient }; }
+
         public static PropertySetElement Create(Document document, StructuralAsset structuralAsset)
         {
-            return document.Add(new PropertySetElement { asset = structuralAsset.Copy(), Name = structuralAsset.Name });
+            var ps = document.Add(new PropertySetElement { Name = structuralAsset.Name });
+            ps.Store(structuralAsset);
+            return ps;
+        }
+
+        private void Store(StructuralAsset a)
+        {
+            asset = a.Copy();
+            XYZ[] v = VectorsOf(a);
+            for (int i = 0; i < Vectors.Length; i++)
+                for (int k = 0; k < 3; k++) this[Vectors[i][k]].Set(v[i][k]);
+            this[BuiltInParameter.PHY_MATERIAL_PARAM_BEHAVIOR].Set((int)a.Behavior);
+            this[BuiltInParameter.PHY_MATERIAL_PARAM_STRUCTURAL_ASSET_CLASS].Set((int)a.StructuralAssetClass);
+            this[BuiltInParameter.PHY_MATERIAL_PARAM_LIGHT_WEIGHT].Set(a.Lightweight ? 1 : 0);
+            this[BuiltInParameter.PHY_MATERIAL_PARAM_CONCRETE_COMPRESSION].Set(a.ConcreteCompression);
+            this[BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_STRENGTH_REDUCTION].Set(a.ConcreteShearStrengthReduction);
+            this[BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_TENSILE_STRENGTH].Set(a.MinimumTensileStrength);
+            this[BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_YIELD_STRESS].Set(a.MinimumYieldStress);
         }
 
         public PropertySetElement Duplicate(Document document, string name)
         {
             var copy = CopyAs<PropertySetElement>(name);
-            copy.asset = asset.Copy();
+            copy.asset = GetStructuralAsset();
             copy.asset.Name = name;
             return copy;
         }
 
-        public StructuralAsset GetStructuralAsset() { return asset.Copy(); }
+        public StructuralAsset GetStructuralAsset()
+        {
+            StructuralAsset a = asset.Copy();
+            Func<int, XYZ> vec = i => new XYZ(this[Vectors[i][0]].AsDouble(), this[Vectors[i][1]].AsDouble(), this[Vectors[i][2]].AsDouble());
+            a.YoungModulus = vec(0);
+            a.PoissonRatio = vec(1);
+            a.ShearModulus = vec(2);
+            a.ThermalExpansionCoefficient = vec(3);
+            a.Behavior = (StructuralBehavior)this[BuiltInParameter.PHY_MATERIAL_PARAM_BEHAVIOR].AsInteger();
+            a.StructuralAssetClass = (StructuralAssetClass)this[BuiltInParameter.PHY_MATERIAL_PARAM_STRUCTURAL_ASSET_CLASS].AsInteger();
+            a.Lightweight = this[BuiltInParameter.PHY_MATERIAL_PARAM_LIGHT_WEIGHT].AsInteger() != 0;
+            a.ConcreteCompression = this[BuiltInParameter.PHY_MATERIAL_PARAM_CONCRETE_COMPRESSION].AsDouble();
+            a.ConcreteShearStrengthReduction = this[BuiltInParameter.PHY_MATERIAL_PARAM_SHEAR_STRENGTH_REDUCTION].AsDouble();
+            a.MinimumTensileStrength = this[BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_TENSILE_STRENGTH].AsDouble();
+            a.MinimumYieldStress = this[BuiltInParameter.PHY_MATERIAL_PARAM_MINIMUM_YIELD_STRESS].AsDouble();
+            return a;
+        }
     }
 
     public partial class HostObject : Element { }
