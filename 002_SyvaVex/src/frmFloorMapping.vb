@@ -60,9 +60,9 @@ Public Class frmFloorMapping
 
             Dim cell As DataGridViewCell = dgv(1, dgv.RowCount - 1)
             If RevitSectionIndex = 0 Then
-                cell.Style.ForeColor = Color.Red
+                cell.Style.ForeColor = System.Drawing.Color.Red
             Else
-                cell.Style.ForeColor = Color.Black
+                cell.Style.ForeColor = System.Drawing.Color.Black
             End If
 
         Next i

@@ -110,13 +110,13 @@ Partial Friend Class frmFrameMapping
             ' A value not in the list falls back to the first choice, so the combo cell never
             ' holds an item it does not contain.
             dgvcbc2.Value = If(comboChoices1.Contains(val1), val1, comboChoices1(0))
-            If highlight Then dgvcbc2.Style.ForeColor = Color.Red
+            If highlight Then dgvcbc2.Style.ForeColor = System.Drawing.Color.Red
             Dim dgvcbc3 As New DataGridViewComboBoxCell
             dgvcbc3.Style = dg.Columns(2).DefaultCellStyle.Clone
             dgvcbc3.DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing
             dgvcbc3.Items.AddRange(comboChoices2)
             dgvcbc3.Value = If(comboChoices2.Contains(val2), val2, comboChoices2(0))
-            If highlight Then dgvcbc3.Style.ForeColor = Color.Red
+            If highlight Then dgvcbc3.Style.ForeColor = System.Drawing.Color.Red
             Dim row1 As New DataGridViewRow()
             row1.Cells.Add(dgvtc1)
             row1.Cells.Add(dgvcbc2)

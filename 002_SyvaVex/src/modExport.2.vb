@@ -12,26 +12,9 @@ Imports System.Math
 Partial Module modExport
 
 #Region "Vars"
-    Public NumberRevitProjectLoadCases, _
-        NumberRevitProjectPointLoads, _
-        NumberRevitProjectLineLoads As Integer
-    Public RevitProjectLevels() As rvtLevels, _
-                                    RevitProjectLines() As rvtLines, _
-                                    RevitProjectWalls() As rvtWalls, _
-                                    RevitProjectGrids() As rvtGrids, _
-                                    RevitProjectFloors() As rvtFloors, _
-                                    RevitProjectFootings() As rvtFloors, _
-                                    RevitProjectArcs() As rvtArcs, _
-                                    RevitProjectLoadCases() As rvtLoadCases, _
-                                    RevitProjectLoadCombos() As rvtLoadCombos, _
-                                    RevitProjectPointLoads() As rvtPointLoads, _
-                                    RevitProjectLineLoads() As rvtLineLoads, _
-                                    RevitProjectAreaLoads() As rvtAreaLoads, _
-                                    RevitProjectMaterials() As rvtMaterials
-    Public MaxRevitLevels, MaxRevitLines, MaxRevitWalls, MaxRevitGrids, _
-        MaxRevitFloors, MaxRevitFootings, MaxRevitArcs, _
-        MaxRevitLoadCases, MaxRevitLoadCombos, MaxRevitPointLoads, MaxRevitLineLoads, MaxRevitAreaLoads, _
-        MaxRevitMaterials As Integer
+    Public NumberRevitProjectLoadCases As Integer
+    Public RevitProjectLevels() As rvtLevels
+    Public MaxRevitLevels As Integer
 #End Region
 
     ''' <summary>

@@ -9,6 +9,9 @@ Imports Autodesk.Revit.UI
 
 Partial Module modExport
 
+    Private Const cLbsPerCuFt_2_KNPerCuM As Double = 0.157087 ' lb/ft³ to kN/m³
+    Private Const cPsi_2_KPscM As Double = 1.0# / 0.145038 ' psi to kN/m², as for the concrete compression below
+
     ''' <summary>
     ''' Pairs a curve with the point to be treated as its start, independent of the curve's own
     ''' end order.

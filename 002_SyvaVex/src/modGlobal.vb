@@ -31,6 +31,7 @@ Module modGlobal
 
     Public ExecutableFilePath As String
     Public Const LEVEL_NONLINEAR As Short = 1
+    Public Const LICENSE_NONLINEAR As Short = LEVEL_NONLINEAR
     Public Const NumberProgramLevels As Short = 1
     Public ProgramLevel As Long
     ''' <summary>

@@ -69,7 +69,7 @@ Partial Module modImport
                             ' A moved wall is also recorded here. If a zenleLixX line number
                             ' repeats, the later wall overwrites the earlier one instead of
                             ' raising an error.
-                            UpdateWallsToRevitApplication(zenleLixXLine) = wall.Id
+                            UpdateWallsToRevitApplication.Item(zenleLixXLine) = wall.Id
                         Next
                     End If
                 End If
@@ -127,7 +127,7 @@ Partial Module modImport
                 If delete Then
                     IDSet.Add(opening.Id)
                 ElseIf zenleLixXWall > 0 Then
-                    UpdateWallOpeningsToRevitApplication(zenleLixXWall) = opening.Id
+                    UpdateWallOpeningsToRevitApplication.Item(zenleLixXWall) = opening.Id
                 End If
 
                 ' tmpNumberRevitOpenings is module-level and is not reset here, so wall openings
@@ -194,7 +194,7 @@ Partial Module modImport
                     Else
                         'update the Revit floor's zenleLixXFloors with the Revit Floor Id
                         For Each zenleLixXFloor As Integer In zenleLixXFloors
-                            UpdateFloorsToRevitApplication(zenleLixXFloor) = floor.Id
+                            UpdateFloorsToRevitApplication.Item(zenleLixXFloor) = floor.Id
                         Next
                     End If
                 End If
@@ -250,7 +250,7 @@ Partial Module modImport
                     Else
                         'update the Revit floor's zenleLixXFloors with the Revit Floor Id
                         For Each zenleLixXFloor As Integer In zenleLixXFloors
-                            UpdateFloorOpeningsToRevitApplication(zenleLixXFloor) = opening.Id
+                            UpdateFloorOpeningsToRevitApplication.Item(zenleLixXFloor) = opening.Id
                         Next
                     End If
                 End If

@@ -17,7 +17,7 @@ Partial Module modImport
 
         ' Stays empty when the parameter is missing. The lookups are then called with "".
         Dim CISLine As String = "" ' The Line Object name as given by ZenleLix
-        Dim lineTypeParam As Parameter = aLineLoad.get_Parameter(CType(-1015083, BuiltInParameter))
+        Dim lineTypeParam As Parameter = aLineLoad.Parameter(CType(-1015083, BuiltInParameter))
         If lineTypeParam IsNot Nothing Then CISLine = lineTypeParam.AsString
         Dim changesDesign As Boolean = False
         If ImportDesigns Then
@@ -222,7 +222,7 @@ Partial Module modImport
                                             ByRef eraseIt As Boolean, _
                                             ByVal logIt As Boolean) As List(Of Integer)
         Dim CISObjLoad As String = "" ' The Area Load Object name as given by ZenleLix
-        Dim objLoadParam As Parameter = anAreaLoad.get_Parameter(CType(-1015083, BuiltInParameter))
+        Dim objLoadParam As Parameter = anAreaLoad.Parameter(CType(-1015083, BuiltInParameter))
         If objLoadParam IsNot Nothing Then CISObjLoad = objLoadParam.AsString
         Dim CIsobjects As List(Of Integer) = AutoDeskModel.GetRevitAreaLoadIndices(anAreaLoad.Id.IntegerValue, _
                                                                            anAreaLoad.UniqueId, CISObjLoad)

@@ -61,7 +61,7 @@ Partial Module modImportNew
             AssignSharedParameter2(newFloor, "SAP2000 Name", ZENLELIXFloor.Name)
             Return newFloor.Id
         Catch ex As Exception
-            AddWarning(ex.Message, , "add new floor")
+            AddWarning(ex.Message, 0, "add new floor")
             Return ElementId.InvalidElementId
         End Try
     End Function
@@ -99,7 +99,7 @@ Partial Module modImportNew
                         FO.SetEntity(newEntity)
                     End If
                 Catch ex As Exception
-                    AddWarning(ex.Message, , "store new floor opening ETABS Guid")
+                    AddWarning(ex.Message, 0, "store new floor opening ETABS Guid")
                 End Try
             End If
             Return FO.Id
@@ -356,12 +356,12 @@ Partial Module modImportNew
                 End If
             Next
         Catch ex As Exception
-            AddWarning(ex.Message, , "retrieve ZenleLix object extents")
+            AddWarning(ex.Message, 0, "retrieve ZenleLix object extents")
         End Try
     End Function
 
     Public Sub ImportAddZENLELIXLevel(ByVal NumberLevels As Integer, ByVal ZENLELIXLevels() As rvtLevels)
-        XMLMainElementAdd("Add-New-Level", "5")
+        XMLMainElementAdd("Add-New-Level", "5", 0, Nothing, Nothing)
         Dim i As Integer
         Dim newLevel As Level
         ' Level data is read from index 1 upward.
@@ -456,7 +456,7 @@ Partial Module modImportNew
             System.GC.Collect()
             System.GC.WaitForPendingFinalizers()
         Catch ex As Exception
-            AddWarning(ex.Message, , "add new level")
+            AddWarning(ex.Message, 0, "add new level")
         End Try
         ' Runs even after a failure above.
         GetProjectLevels()

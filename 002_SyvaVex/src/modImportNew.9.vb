@@ -26,7 +26,7 @@ Partial Module modImportNew
     Public Sub UpdateLevelsToRevitApplication(NumberLevels As Integer, _
                                               ByVal ZENLELIXLevels() As rvtLevels)
 
-        XMLMainElementAdd("Update-Levels", "12")
+        XMLMainElementAdd("Update-Levels", "12", 0, Nothing, Nothing)
 
         Try
             Dim zenlelixSorted As Integer
@@ -255,7 +255,7 @@ Partial Module modImportNew
         Dim gst As Grid = Nothing
         Dim pl As Autodesk.Revit.DB.Line = Nothing
         Dim i As Integer
-        XMLMainElementAdd("Add-New-Grid", "6")
+        XMLMainElementAdd("Add-New-Grid", "6", 0, Nothing, Nothing)
 
         'first get number of grids and failure limits
         For i = 1 To NumberGrids
@@ -306,7 +306,7 @@ Partial Module modImportNew
     End Sub
 
     Public Function ImportAddZENLELIXLines() As SortedDictionary(Of Integer, ElementId)
-        XMLMainElementAdd("Add-New-Frame", "7")
+        XMLMainElementAdd("Add-New-Frame", "7", 0, Nothing, Nothing)
 
         ImportAddZENLELIXLines = New SortedDictionary(Of Integer, ElementId)
 

@@ -441,6 +441,7 @@ Partial Module modVer3
         Dim deletedAreaLoadsYUniqueIds As SortedSet(Of String)
         Dim deletedAreaLoadsZGuids As SortedSet(Of Guid)
         Dim deletedAreaLoadsZUniqueIds As SortedSet(Of String)
+        Dim rvtPointLoadsToErase As List(Of ElementId)
 
 
         Dim meshedColumnObjectGuids As SortedDictionary(Of Guid, List(Of String))

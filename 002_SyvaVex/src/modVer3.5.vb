@@ -144,6 +144,7 @@ Partial Public Structure S_AutoDeskModel
       Me.deletedAreaLoadsYUniqueIds = New SortedSet(Of String)
       Me.deletedAreaLoadsZGuids = New SortedSet(Of Guid)
       Me.deletedAreaLoadsZUniqueIds = New SortedSet(Of String)
+      Me.rvtPointLoadsToErase = New List(Of Autodesk.Revit.DB.ElementId)
 
       Me.meshedColumnObjectGuids = New SortedDictionary(Of Guid, List(Of String))
       Me.meshedBeamObjectGuids = New SortedDictionary(Of Guid, List(Of String))
