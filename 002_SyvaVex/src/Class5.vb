@@ -12,10 +12,55 @@ Public Class Class5
     Implements Autodesk.Revit.UI.IExternalCommand
 
     ''' <summary>
-    ''' Runs the export: licence, options dialog, status dialog, then the binary save. Every exit
-    ''' after the log opens closes the log and XML and releases the licence.
+    ''' Runs the export: the shared start with the licence check, then ExportToETABS.
     ''' </summary>
     Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+        Dim ending As Result
+        Try
+            If Not StartCommand(commandData, ending) Then Return ending
+        Catch ex As Exception
+            OverAllGlobalError(ex, "update ETABS model")
+            Return Result.Succeeded
+        End Try
+        Return ExportToETABS(commandData, True, "Export to Update Existing ETABS Model", "exported to update ETABS model", "update ETABS model")
+    End Function
+
+    ''' <summary>
+    ''' The start that every command shares: version check, family-name mapping and licence.
+    ''' Returns True once the licence is held; otherwise ending holds what Execute returns.
+    ''' </summary>
+    Friend Shared Function StartCommand(ByVal commandData As ExternalCommandData, ByRef ending As Result) As Boolean
+        ' These flags are shared state, so they are reset before the dialogs can set them for
+        ' this run.
+        SharedFileDefined = False
+        FormCancelled = False
+        SetRevitApplication(commandData.Application)
+        ending = Result.Failed
+        If Not CheckMatchingRevitVersion(commandData) Then
+            Return False
+        End If
+
+        If Not InitializeInternationalToEnglishFamilyAndParameterDictionary() Then
+            Return False
+        End If
+
+        InitializeLevel()
+        CheckOnLicense()
+        ' A licence error releases the licence and ends the command as Succeeded, not Failed.
+        If LicenseError() Then
+            ReleaseLicense()
+            ending = Result.Succeeded
+            Return False
+        End If
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The export once the licence is held (Class5 updates an existing model, Class1 creates a new
+    ''' one): options dialog, status dialog, then the binary save. Every exit after the log opens
+    ''' closes the log and XML and releases the licence.
+    ''' </summary>
+    Friend Shared Function ExportToETABS(ByVal commandData As ExternalCommandData, ByVal updating As Boolean, ByVal title As String, ByVal logText As String, ByVal operationName As String) As Result
 
         Dim AllElementIds As ICollection(Of ElementId)
         Dim SelectedElementIds As ICollection(Of ElementId)
@@ -28,27 +73,6 @@ Public Class Class5
         Dim oFormatOptions As Autodesk.Revit.DB.FormatOptions
 
         Try
-            ' These flags are shared state, so they are reset before the dialogs can set them for
-            ' this run.
-            SharedFileDefined = False
-            FormCancelled = False
-            SetRevitApplication(commandData.Application)
-            If Not CheckMatchingRevitVersion(commandData) Then
-                Return Result.Failed
-            End If
-
-            If Not InitializeInternationalToEnglishFamilyAndParameterDictionary() Then
-                Return Result.Failed
-            End If
-
-            InitializeLevel()
-            CheckOnLicense()
-            ' A licence error releases the licence and ends the command as Succeeded, not Failed.
-            If LicenseError() Then
-                ReleaseLicense()
-                Return Result.Succeeded
-            End If
-
             AutoDeskModel.Initialize()
 
             EdbDirectory = commandData.Application.ActiveUIDocument.Document.PathName
@@ -72,7 +96,7 @@ Public Class Class5
 
             oForm = New frmOptions
 
-            oForm.Text = "Export to Update Existing ETABS Model"
+            oForm.Text = title
             oForm.mAllElements = AllElementIds
             oForm.mSelectedElements = SelectedElementIds
             oForm.chkSelection.Checked = DoRevitSelectedItemsOnly
@@ -96,7 +120,7 @@ Public Class Class5
             End If
 
             OpenLogFile(EdbDirectory, _
-                          "exported to update ETABS model", False)
+                          logText, False)
 
             CheckCurrentRevitVersionAndRevitBuild()
 
@@ -107,11 +131,11 @@ Public Class Class5
             sForm = New FrmStatus
 
             sForm.mDoingImport = False
-            sForm.mUpdateEtabsModel = True
+            sForm.mUpdateEtabsModel = updating
             ' Uses only the selected elements while DoRevitSelectedItemsOnly is true, otherwise
             ' every element.
             sForm.mElements = If(DoRevitSelectedItemsOnly, SelectedElementIds, AllElementIds)
-            sForm.Text = "Export to Update Existing ETABS Model"
+            sForm.Text = title
             sForm.ShowDialog()
             sForm.Dispose()
             If FormCancelled Then
@@ -137,7 +161,7 @@ Public Class Class5
             ' CInt(False) is 0.
             AutoDeskModel.IsRevitModelAvailable = -1
             AutoDeskModel.ModelAvailable = -1
-            AutoDeskModel.IsUpdatingETABSModel = -1
+            AutoDeskModel.IsUpdatingETABSModel = CInt(updating)
             AutoDeskModel.SelectedObjectOnly = CInt(DoRevitSelectedItemsOnly)
 
             oUnits = pApplication.ActiveUIDocument.Document.GetUnits
@@ -177,7 +201,7 @@ Public Class Class5
             Return Result.Succeeded
         Catch ex As Exception
             ' Any error is reported, and the command still returns Succeeded.
-            OverAllGlobalError(ex, "update ETABS model")
+            OverAllGlobalError(ex, operationName)
             Return Result.Succeeded
         Finally
 
