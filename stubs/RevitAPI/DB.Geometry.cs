@@ -116,7 +116,7 @@ namespace Autodesk.Revit.DB
 
     public partial class Arc : Curve
     {
-        private XYZ center, normal, xAxis, yAxis;
+        private XYZ center, normal, xAxis, yAxis, end0, end1;
         private double radius, sweep;
 
         // The arc from end0 to end1 through pointOnArc.
@@ -126,7 +126,7 @@ namespace Autodesk.Revit.DB
             double nn = n.DotProduct(n);
             if (nn < 1e-18) throw new ArgumentException("The points lie on one line.");
             XYZ c = pointOnArc + (b.Multiply(a.DotProduct(a)) - a.Multiply(b.DotProduct(b))).CrossProduct(n).Multiply(1.0 / (2 * nn));
-            var arc = new Arc { center = c, radius = (end0 - c).GetLength() };
+            var arc = new Arc { center = c, radius = (end0 - c).GetLength(), end0 = end0, end1 = end1 };
             arc.normal = (pointOnArc - end0).CrossProduct(end1 - end0).Normalize();
             arc.xAxis = (end0 - c).Normalize();
             arc.yAxis = arc.normal.CrossProduct(arc.xAxis);
@@ -147,8 +147,8 @@ namespace Autodesk.Revit.DB
 
         public override XYZ GetEndPoint(int index)
         {
-            if (index == 0) return PointAt(0);
-            if (index == 1) return PointAt(sweep);
+            if (index == 0) return end0;
+            if (index == 1) return end1;
             throw new ArgumentOutOfRangeException("index");
         }
 
@@ -157,13 +157,13 @@ namespace Autodesk.Revit.DB
         {
             int n = Math.Max(2, (int)Math.Ceiling(sweep / (Math.PI / 36)));
             var pts = new List<XYZ>();
-            for (int i = 0; i <= n; i++) pts.Add(PointAt(sweep * i / n));
+            for (int i = 0; i <= n; i++) pts.Add(i == 0 ? end0 : i == n ? end1 : PointAt(sweep * i / n));
             return pts;
         }
 
         internal override Curve Map(Func<XYZ, XYZ> f)
         {
-            return Create(f(GetEndPoint(0)), f(GetEndPoint(1)), f(PointAt(sweep / 2)));
+            return Create(f(end0), f(end1), f(PointAt(sweep / 2)));
         }
     }
 

@@ -19,11 +19,13 @@ namespace Autodesk.Revit.DB
     public partial class Parameter : APIObject
     {
         private object value;
+        private readonly Element owner;
 
-        internal Parameter(Definition definition, BuiltInParameter builtIn)
+        internal Parameter(Definition definition, BuiltInParameter builtIn, Element owner)
         {
             Definition = definition;
             BuiltIn = builtIn;
+            this.owner = owner;
         }
 
         internal BuiltInParameter BuiltIn { get; private set; }
@@ -32,7 +34,7 @@ namespace Autodesk.Revit.DB
         // A parameter takes the storage type of the first value set on it.
         public StorageType StorageType { get; private set; }
 
-        internal Parameter CopyFor() { return new Parameter(Definition, BuiltIn) { value = value, StorageType = StorageType }; }
+        internal Parameter CopyFor(Element copy) { return new Parameter(Definition, BuiltIn, copy) { value = value, StorageType = StorageType }; }
 
         public double AsDouble() { return value is double || value is int ? Convert.ToDouble(value) : 0; }
         public int AsInteger() { return value is int ? (int)value : 0; }
@@ -41,6 +43,8 @@ namespace Autodesk.Revit.DB
 
         private bool Store(object v, StorageType t)
         {
+            Parameter p = owner.Hold(this);
+            if (p != this) return p.Store(v, t);
             if (StorageType != StorageType.None && StorageType != t) return false;
             StorageType = t;
             value = v;
@@ -48,7 +52,7 @@ namespace Autodesk.Revit.DB
         }
 
         public bool Set(double value) { return Store(value, StorageType.Double); }
-        public bool Set(int value) { return StorageType == StorageType.Double ? Store((double)value, StorageType.Double) : Store(value, StorageType.Integer); }
+        public bool Set(int value) { return owner.Hold(this).StorageType == StorageType.Double ? Store((double)value, StorageType.Double) : Store(value, StorageType.Integer); }
         public bool Set(string value) { return Store(value, StorageType.String); }
         public bool Set(ElementId value) { return Store(value, StorageType.ElementId); }
     }
