@@ -27,7 +27,6 @@ namespace Autodesk.Revit.DB
         LOAD_AREA_FORCE_FZ2,
         LOAD_AREA_FORCE_FZ3,
         LOAD_CASE_CATEGORY,
-        LOAD_CASE_ID,
         LOAD_LINEAR_FORCE_FX1,
         LOAD_LINEAR_FORCE_FX2,
         LOAD_LINEAR_FORCE_FY1,
@@ -133,7 +132,9 @@ namespace Autodesk.Revit.DB
         WALL_USER_HEIGHT_PARAM,
         YZ_JUSTIFICATION,
         Y_JUSTIFICATION,
-        Z_JUSTIFICATION
+        Z_JUSTIFICATION,
+        // The add-in also sets a load's load case through the raw number -1015000, so the name carries that value.
+        LOAD_CASE_ID = -1015000
     }
 
     // Category element ids carry these integer values; negative so they never meet an element's id.
