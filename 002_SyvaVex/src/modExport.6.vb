@@ -103,7 +103,7 @@ Partial Module modExport
                 Dim jOffset As Double = 0
                 Dim iOffsetY As Double = 0
                 Dim jOffsetY As Double = 0
-                Dim cardPoint As Integer = GetFrameCardinalPoint(familyInstance, iOffset, jOffsetY, jOffset, jOffsetY)
+                Dim cardPoint As Integer = GetFrameCardinalPoint(familyInstance, iOffset, iOffsetY, jOffset, jOffsetY)
 
                 ' Slot 0 is never filled by the family types, which start at slot 1, so it carries
                 ' the cardinal point and offsets. Parameter slot 0 is left empty and slots 1 to 5

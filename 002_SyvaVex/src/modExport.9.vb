@@ -52,13 +52,13 @@ Partial Module modExport
             stuctureAssetClass = CType(p0.AsInteger(), StructuralAssetClass)
         End If
 
-        ' Only Concrete (2) and Metal (1) are mapped. Any other class, or a missing class
+        ' Only Concrete (1) and Metal (2) are mapped, as in the asset path. Any other class, or a missing class
         ' parameter, leaves the MaterialType set by Initialize.
         Select Case stuctureAssetClass
             Case StructuralAssetClass.Concrete
-                outMaterial.MaterialType = 2
-            Case StructuralAssetClass.Metal
                 outMaterial.MaterialType = 1
+            Case StructuralAssetClass.Metal
+                outMaterial.MaterialType = 2
         End Select
 
         SetIntegerFromParameter(outMaterial.Behaviour, inMaterial.Parameter(BuiltInParameter.STRUCTURAL_MATERIAL_TYPE_PARAM)) ' behavior
