@@ -72,7 +72,7 @@ Partial Module modImport
         Dim zMax As Double = Max(z1, z2)
 
         Dim lineType As Long = AutoDeskModel.RevitLines(firstLineNo).LineType
-        Dim sectionName As String = AutoDeskModel.RevitLines(firstLineNo).Section.Name
+        Dim sectionName As String = Trim(AutoDeskModel.RevitLines(firstLineNo).Section.Name)
         Try
             Dim shapeType As FamilySymbol = Nothing
 

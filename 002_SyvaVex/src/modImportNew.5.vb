@@ -318,7 +318,7 @@ Partial Module modImportNew
         For Each zenlelixSecKVP As KeyValuePair(Of String, rvtSection) In ZENLELIXBeamSections
             count += 1
             Try
-                If count = 1 Or count Mod 5 = 0 Then
+                If StatusForm IsNot Nothing AndAlso (count = 1 Or count Mod 5 = 0) Then
                     StatusForm.Activate()
                     count += 1
                     StatusForm.lbl.Text = "Processing Frame Member Section...(" & Trim(Str(count)) & "/" & Trim(Str(total)) & ")"
@@ -352,7 +352,7 @@ Partial Module modImportNew
             Dim zenlelixSecItemValue As rvtSection = zenlelixSecItem.Value
             Try
                 count += 1
-                If count = 1 Or count Mod 5 = 0 Then
+                If StatusForm IsNot Nothing AndAlso (count = 1 Or count Mod 5 = 0) Then
                     StatusForm.Activate()
                     count += 1
                     StatusForm.lbl.Text = "Processing Frame Member Section...(" & Trim(Str(count)) & "/" & Trim(Str(total)) & ")"

@@ -234,7 +234,7 @@ Partial Public Structure S_AutoDeskModel
       Next
 
       For i = 1 To Me.NumberRevitWalls
-         If Me.RevitWalls(i).IsOpening Then noOpenings += 1 Else noWalls += 1
+         If Me.RevitWalls(i).isOpeningProp Then noOpenings += 1 Else noWalls += 1
       Next
 
    End Sub

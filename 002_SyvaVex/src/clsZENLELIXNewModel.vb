@@ -1,0 +1,29 @@
+Imports System
+Imports Autodesk.Revit.UI
+Imports Autodesk.Revit.DB
+Imports Autodesk.Revit.Attributes
+
+'_____________________________________________________________________________________________________________________
+<Transaction(TransactionMode.Automatic)> _
+<Regeneration(RegenerationOption.Manual)> _
+<System.Runtime.InteropServices.Guid("89F7AB6D-05AB-4b3e-97BD-6BB96030E96D")> _
+Public Class clsZENLELIXNewModel
+    Implements Autodesk.Revit.UI.IExternalCommand
+
+    ''' <summary>
+    ''' Imports an ETABS, SAFE or SAP2000 model into the project as new: the shared start with the
+    ''' licence check, then the import that Class2 also runs, adding the model's elements.
+    ''' </summary>
+    Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
+        Dim ending As Result
+        Try
+            If Not Class5.StartCommand(commandData, ending) Then Return ending
+        Catch ex As Exception
+            OverAllGlobalError(ex, "create new Revit Structure project")
+            Return Result.Succeeded
+        End Try
+        Return ImportFromEXR(commandData, True)
+    End Function
+
+End Class
+'_____________________________________________________________________________________________________________________

@@ -1,0 +1,121 @@
+Imports Autodesk.Revit.DB
+Imports Autodesk.Revit.DB.Structure
+Imports Autodesk.Revit.UI
+Imports SyvaVex
+Imports SyvaVex.modVer3
+
+''' <summary>
+''' The import to a new project (clsZENLELIXNewModel), through the routine its Execute runs once the
+''' licence is held.
+''' </summary>
+<Collection("SyvaVex")>
+Public Class ImportNewTests
+    ' Internal units (kg, ft, s) per kip and per kip/ft alike.
+    Private Const K As Double = 1000 * 4.44822162 * 3.28084
+    Private ReadOnly folder As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "import-" & Guid.NewGuid().ToString("N"))).FullName
+    Private ReadOnly data As ExternalCommandData = ImportProject(folder)
+    Private ReadOnly doc As Document = data.Application.ActiveUIDocument.Document
+    Private ReadOnly exr As String = Path.Combine(folder, "Model.EXR")
+
+    Private Function Import(ByVal exrName As String, ByRef result As Result, ParamArray steps() As KeyValuePair(Of String, Func(Of Form, Boolean))) As List(Of String)
+        Dim r As Result
+        Dim texts = Answering(Sub()
+                                  SetRevitApplication(data.Application)
+                                  CheckMatchingRevitVersion(data)
+                                  InitializeInternationalToEnglishFamilyAndParameterDictionary()
+                                  SetFormCancelled(False)
+                                  r = modImport.ImportFromEXR(data, True)
+                              End Sub, exrName, If(steps.Length = 0, {Press("frmUpdate")}, steps))
+        result = r
+        Return texts
+    End Function
+
+    Private Function Instances(ByVal type As StructuralType) As List(Of FamilyInstance)
+        Return OfClass(Of FamilyInstance)(doc).Where(Function(f) f.StructuralType = type).ToList()
+    End Function
+
+    <Fact>
+    Public Sub ImportsTheModelIntoANewProject()
+        FillExrModel()
+        modImport.WriteEXRFile(exr)
+        Dim result As Result
+        Import(exr, result)
+
+        Assert.Equal(Result.Succeeded, result)
+        Assert.Equal({"Base 0", "Story1 12"}, OfClass(Of Level)(doc).OrderBy(Function(l) l.Elevation).Select(Function(l) l.Name & " " & l.Elevation))
+        Assert.Equal({"A", "B"}, OfClass(Of Grid)(doc).Select(Function(g) g.Name).OrderBy(Function(n) n))
+        Dim columns = Instances(StructuralType.Column)
+        Assert.Equal({"(0, 0) W10X49", "(20, 0) C12X18"}, columns.Select(Function(c) String.Format("({0}, {1}) {2}", CType(c.Location, LocationPoint).Point.X, CType(c.Location, LocationPoint).Point.Y, c.Symbol.Name)).OrderBy(Function(s) s))
+        Dim concrete = columns.Single(Function(c) c.Symbol.Name = "C12X18").Symbol
+        Assert.Equal(1.5, concrete.LookupParameter("h").AsDouble())
+        ' The beam's section name comes padded; it is matched trimmed.
+        Dim beam = Instances(StructuralType.Beam).Single()
+        Assert.Equal("W12X26", beam.Symbol.Name)
+        Assert.Equal(New XYZ(20, 0, 12).ToString(), CType(beam.Location, LocationCurve).Curve.GetEndPoint(1).ToString())
+        ' The brace's section is in the library's catalog only.
+        Dim brace = Instances(StructuralType.Brace).Single()
+        Assert.Equal("W-Wide Flange:W14X30", brace.Symbol.Family.Name & ":" & brace.Symbol.Name)
+        Assert.Equal("WALL6", OfClass(Of Wall)(doc).Single().WallType.Name)
+        Dim floor = OfClass(Of Floor)(doc).Single()
+        Assert.Equal(2, OfClass(Of Opening)(doc).Count)
+        Assert.Contains(OfClass(Of Opening)(doc), Function(o) o.BoundaryCurves IsNot Nothing AndAlso o.BoundaryCurves.Size = 4)
+        Assert.Contains("A992Fy50", OfClass(Of Material)(doc).Select(Function(m) m.Name))
+        Assert.Contains("4000Psi", OfClass(Of Material)(doc).Select(Function(m) m.Name))
+        Assert.Equal({"DEAD", "LIVE"}, OfClass(Of LoadCase)(doc).Select(Function(c) c.Name).OrderBy(Function(n) n))
+        Assert.Equal(-10 * K, OfClass(Of PointLoad)(doc).Single().Force.Z, 3)
+        Assert.Equal(-1 * K, OfClass(Of LineLoad)(doc).Single().Force1.Z, 3)
+        Assert.Equal(-0.05 * K, OfClass(Of AreaLoad)(doc).Single().Force1.Z, 3)
+        Dim combo = OfClass(Of LoadCombination)(doc).Single()
+        Assert.Equal("1.2D+1.6L", combo.Name)
+        Assert.Equal({1.2, 1.6}, combo.Factor)
+        Assert.Contains("imported to create new Revit Structure project", File.ReadAllText(Path.Combine(folder, "Project1.EXRlog")))
+        Assert.Contains("<AddNewFrame>", File.ReadAllText(Path.Combine(folder, "Project1.xml")))
+    End Sub
+
+    <Theory>
+    <InlineData(2, "older version")>
+    <InlineData(6, "newer version")>
+    Public Sub RejectsVersionsItCannotRead(ByVal version As Integer, ByVal said As String)
+        FillExrModel()
+        AutoDeskModel.VersionNo = version
+        modImport.WriteEXRFile(exr)
+        Dim before = OfClass(Of Element)(doc).Count
+        Dim result As Result
+        Dim texts = Import(exr, result)
+
+        Assert.Equal(Result.Failed, result)
+        Assert.Contains(said, Assert.Single(texts))
+        Assert.Equal(before, OfClass(Of Element)(doc).Count)
+        Assert.False(File.Exists(Path.Combine(folder, "Project1.EXRlog")))
+    End Sub
+
+    <Fact>
+    Public Sub CancelInTheOpenDialogImportsNothing()
+        Dim before = OfClass(Of Element)(doc).Count
+        Dim result As Result
+        Import(Nothing, result)
+
+        Assert.Equal(Result.Cancelled, result)
+        Assert.Equal(before, OfClass(Of Element)(doc).Count)
+        Assert.False(File.Exists(Path.Combine(folder, "Project1.EXRlog")))
+    End Sub
+
+    ''' <summary>A type chosen for a section in frmFrameMapping is the one its frames get.</summary>
+    <Fact>
+    Public Sub TheFrameMappingChoiceIsCreated()
+        FillExrModel()
+        modImport.WriteEXRFile(exr)
+        Dim result As Result
+        Import(exr, result,
+               Press("frmUpdate", "Frame Sections ..."),
+               AnswerWith("frmFrameMapping", Function(f)
+                                                 Dim grid = CType(f, frmFrameMapping).beamSectionsDgv
+                                                 grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "W12X26").Cells(2).Value = "W14X30"
+                                                 Return ClickOn(f, "OK")
+                                             End Function),
+               Press("frmUpdate"))
+
+        Assert.Equal(Result.Succeeded, result)
+        Assert.Equal("W14X30", Instances(StructuralType.Beam).Single().Symbol.Name)
+    End Sub
+End Class
