@@ -170,7 +170,7 @@ NotInheritable Class ExportModel
             ElseIf TypeOf f Is FrmStatus Then
                 If CType(f, FrmStatus).cmdOK.Enabled Then click(If(cancelIn = "status", "Cancel", "OK"))
             ElseIf f.Text = "Save EXR File" Then
-                AllControls(f).OfType(Of ComboBox)().First().Text = exr
+                AllControls(f).OfType(Of ComboBox)().Last(Function(b) b.GetType() Is GetType(ComboBox)).Text = exr
                 click(If(cancelIn = "save", "Cancel", "Save"))
             ElseIf f.GetType().Name = "MessageBoxForm" Then
                 f.Close()

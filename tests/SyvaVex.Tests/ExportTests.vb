@@ -30,6 +30,13 @@ Public Class ExportTests
         End Try
     End Function
 
+    ' The name typed into the save dialog, not the one it offers.
+    Private Shared ReadOnly Property Exr As String
+        Get
+            Return Path.Combine(Path.GetDirectoryName(ExportModel.Doc.PathName), "Exchange.exr")
+        End Get
+    End Property
+
     Private Shared Function Beside(ByVal ext As String) As String
         Return Path.ChangeExtension(ExportModel.Doc.PathName, ext)
     End Function
@@ -37,9 +44,9 @@ Public Class ExportTests
     <Fact>
     Public Sub Class5ExportsTheWholeModelToUpdate()
         Dim app = ExportModel.NewProject()
-        Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, True, False, Beside(".exr")))
+        Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, True, False, Exr))
         Assert.True(File.Exists(Beside(".EXRlog")) AndAlso File.Exists(Beside(".xml")))
-        Assert.True(ReadBack(Beside(".exr")))
+        Assert.True(ReadBack(Exr))
         With AutoDeskModel
             Assert.Equal({3, -1, -1, -1, 0}, {.VersionNo, .ModelAvailable, .IsRevitModelAvailable, .IsUpdatingETABSModel, .SelectedObjectOnly})
             Assert.Equal("2015.0", .Version)
@@ -79,8 +86,8 @@ Public Class ExportTests
     <InlineData(True, 0, 0, -1)>
     Public Sub ASelectionCarriesLevelsAndLoadCasesOnlyForANewModel(ByVal updating As Boolean, ByVal levels As Integer, ByVal cases As Integer, ByVal updateFlag As Integer)
         Dim app = ExportModel.NewProject()
-        Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, updating, True, Beside(".exr")))
-        Assert.True(ReadBack(Beside(".exr")))
+        Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, updating, True, Exr))
+        Assert.True(ReadBack(Exr))
         With AutoDeskModel
             Assert.Equal({updateFlag, -1}, {.IsUpdatingETABSModel, .SelectedObjectOnly})
             Assert.Equal({levels, 2, 0, 0, cases, 0, 1, 1, 0}, {.NumberRevitLevels, .NumberRevitLines, .NumberRevitWalls, .NumberRevitFloors, .NumberRevitLoadCases, .NumberRevitLoadCombos,
@@ -96,8 +103,8 @@ Public Class ExportTests
     <InlineData("save")>
     Public Sub CancelInADialogEndsCancelled(ByVal dialog As String)
         Dim app = ExportModel.NewProject()
-        Assert.Equal(Result.Cancelled, ExportModel.RunExport(app, True, False, Beside(".exr"), dialog))
-        Assert.False(File.Exists(Beside(".exr")))
+        Assert.Equal(Result.Cancelled, ExportModel.RunExport(app, True, False, Exr, dialog))
+        Assert.False(File.Exists(Exr))
         Assert.Equal(dialog <> "options", File.Exists(Beside(".EXRlog")))
         If dialog <> "options" Then File.Delete(Beside(".EXRlog"))
     End Sub
