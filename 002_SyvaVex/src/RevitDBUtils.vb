@@ -826,11 +826,11 @@ Public Module RevitDBUtils
         End Try
     End Function
     ''' <summary>
-    ''' ETABSGuid is left unchanged when the parameter is missing.
+    ''' Reads the parameter the import writes a load's ETABS GUID to. ETABSGuid is left unchanged when the parameter is missing.
     ''' </summary>
     Public Sub RetrieveLoadETABSGUID(ByVal Element As Element, ByRef ETABSGuid As String)
         Dim param As Parameter
-        param = Element.Parameter(BuiltInParameter.INSTANCE_FREE_HOST_OFFSET_PARAM)
+        param = Element.Parameter(CType(-1015083, BuiltInParameter))
         If Not (param Is Nothing) Then
             ETABSGuid = param.AsString
         End If

@@ -127,6 +127,7 @@ NotInheritable Class ExportModel
         For i = 0 To 1
             Dim pl = c.NewPointLoad(P(20 * i, 0, 12), P(0, 0, -10 * K), P(5 * K, 0, 0), False, Nothing, Nothing)
             pl(BuiltInParameter.LOAD_CASE_ID).Set(cases(i).Id)
+            pl(CType(-1015083, BuiltInParameter)).Set("P" & i) ' where the import keeps a load's ETABS GUID
             Dim ll = c.NewLineLoad(P(0, 10 * i, 12), P(0, 0, -2 * K), P(0, 0, 0), P(20, 10 * i, 12), P(0, 0, -3 * K), P(0, 0, 0), False, False, False, Nothing, Nothing)
             ll(BuiltInParameter.LOAD_CASE_ID).Set(cases(i).Id)
             Dim al = c.NewAreaLoad(New List(Of XYZ) From {P(0, 0, 12 * (i + 1)), P(20, 0, 12 * (i + 1)), P(20, 10, 12 * (i + 1)), P(0, 10, 12 * (i + 1))}, P(0, 0, -0.05 * K), False, Nothing)
