@@ -41,13 +41,15 @@ NotInheritable Class ExportModel
         Return app
     End Function
 
-    Shared Function NewSymbol(ByVal family As String, ByVal name As String, ByVal b As Double, ByVal h As Double) As FamilySymbol
-        Dim f = Doc.GetElement(New FilteredElementCollector(Doc).OfClass(GetType(Family)).ToElementIds().FirstOrDefault(Function(i) Doc.GetElement(i).Name = family))
-        If f Is Nothing Then f = Doc.Add(New Family With {.Name = family})
-        Dim s = Doc.Add(New FamilySymbol(CType(f, Family)) With {.Name = name})
+    Shared Function NewSymbol(ByVal f As Family, ByVal name As String, ByVal b As Double, ByVal h As Double) As FamilySymbol
+        Dim s = Doc.Add(New FamilySymbol(f) With {.Name = name})
         s("b").Set(b)
         s("h").Set(h)
         Return s
+    End Function
+
+    Shared Function NewFamily(ByVal name As String) As Family
+        Return Doc.Add(New Family With {.Name = name})
     End Function
 
     Private Shared Sub Build()
@@ -69,15 +71,15 @@ NotInheritable Class ExportModel
         steel(BuiltInParameter.ELEM_STRUCTURAL_MATERIAL_CLASS_PARAM).Set(CInt(StructuralAssetClass.Metal))
         steel(BuiltInParameter.STRUCTURAL_MATERIAL_PARAM_YOUNGS_MODULUS).Set(29000.0)
 
-        Dim col = NewSymbol("Concrete-Rectangular-Column", "12 x 24", 1.0, 2.0)
-        NewSymbol("Concrete-Rectangular-Column", "18 x 18", 1.5, 1.5)
+        Dim colFamily = NewFamily("Concrete-Rectangular-Column"), col = NewSymbol(colFamily, "12 x 24", 1.0, 2.0)
+        NewSymbol(colFamily, "18 x 18", 1.5, 1.5)
         For Each x In {0.0, 20.0}
             Dim fi = c.NewFamilyInstance(P(x, 0, 0), col, lv(0), StructuralType.Column)
             fi(BuiltInParameter.FAMILY_TOP_LEVEL_PARAM).Set(lv(1).Id)
             fi(BuiltInParameter.STRUCTURAL_MATERIAL_PARAM).Set(concrete.Id)
             Picked.Add(fi.Id)
         Next
-        Dim beam = NewSymbol("Concrete-Rectangular Beam", "16 x 30", 16 / 12.0, 2.5)
+        Dim beam = NewSymbol(NewFamily("Concrete-Rectangular Beam"), "16 x 30", 16 / 12.0, 2.5)
         For Each y In {0.0, 10.0}
             Dim fi = c.NewFamilyInstance(Line.CreateBound(P(0, y, 12), P(20, y, 12)), beam, lv(1), StructuralType.Beam)
             fi(BuiltInParameter.STRUCTURAL_MATERIAL_PARAM).Set(concrete.Id)
@@ -90,7 +92,7 @@ NotInheritable Class ExportModel
                 am("End Frame " & d).Set(If(d = "Mz", 1, 0))
             Next
         Next
-        Dim brace = NewSymbol("HSS-Hollow Structural Section", "HSS6X6X1/2", 0.5, 0.5)
+        Dim brace = NewSymbol(NewFamily("HSS-Hollow Structural Section"), "HSS6X6X1/2", 0.5, 0.5)
         For Each x In {0.0, 20.0}
             c.NewFamilyInstance(Line.CreateBound(P(x, 0, 0), P(x, 10, 12)), brace, lv(0), StructuralType.Brace)(BuiltInParameter.STRUCTURAL_MATERIAL_PARAM).Set(steel.Id)
         Next
@@ -112,7 +114,7 @@ NotInheritable Class ExportModel
             Dim f = c.NewFloor(Lines(P(0, 0, z), P(20, 0, z), P(20, 10, z), P(0, 10, z)), ft, If(z = 12, lv(1), lv(2)), True, XYZ.BasisZ)
             If z = 12 Then c.NewOpening(f, Lines(P(2, 2, z), P(4, 2, z), P(4, 4, z), P(2, 4, z)), True)
         Next
-        Dim footing = NewSymbol("Footing-Rectangular", "72 x 48 x 18", 0, 0)
+        Dim footing = NewSymbol(NewFamily("Footing-Rectangular"), "72 x 48 x 18", 0, 0)
         footing("Width").Set(6.0)
         footing("Length").Set(4.0)
         footing("Thickness").Set(1.5)
@@ -148,17 +150,11 @@ NotInheritable Class ExportModel
     ''' </summary>
     Shared Function RunExport(ByVal app As UIApplication, ByVal updating As Boolean, ByVal selection As Boolean, ByVal exr As String, Optional ByVal cancelIn As String = "") As Result
         app.ActiveUIDocument.Selection.SetElementIds(If(selection, Picked, New List(Of ElementId)))
-        Dim result As Result
-        Dim timer As New Timer With {.Interval = 200}
-        AddHandler timer.Tick, Sub() Answer(selection, exr, cancelIn)
-        timer.Start()
-        Try
-            result = Class5.ExportToETABS(New ExternalCommandData(app), updating, "Export", "exported", "export")
-        Finally
-            timer.Stop()
-            timer.Dispose()
-        End Try
-        Return result
+        Using timer As New Timer With {.Interval = 200}
+            AddHandler timer.Tick, Sub() Answer(selection, exr, cancelIn)
+            timer.Start()
+            Return Class5.ExportToETABS(New ExternalCommandData(app), updating, "Export", "exported", "export")
+        End Using
     End Function
 
     Private Shared Sub Answer(ByVal selection As Boolean, ByVal exr As String, ByVal cancelIn As String)
