@@ -44,7 +44,7 @@ Public Class frmFloorMapping
         cboRevit_Section.Items.AddRange(choices)
 
         dgv.Rows.Clear()
-        For i = 0 To NumberZENLELIXFloorSections - 1
+        For i = 0 To NumberETABSFloorSections - 1
 
             ' Section arrays are 1-based, so row i holds section i + 1. A cross-reference of 0
             ' means the section has no mapped floor type.

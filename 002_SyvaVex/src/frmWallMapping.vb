@@ -37,7 +37,7 @@ Public Class frmWallMapping
 
         cboRevit_Section.Items.AddRange(TmpArray)
 
-        Counter = NumberZENLELIXWallSections
+        Counter = NumberETABSWallSections
         dgv.Rows.Clear()
 
         ' Row n shows section n + 1, because the section arrays are read from index 1.

@@ -152,21 +152,6 @@ Partial Module modImport
         End Try
     End Function
 
-    ''' <summary>
-    ''' Writes AutoDeskModel to an .EXR with SaveAutoDeskModel, as the analysis program's side of the
-    ''' exchange writes it back. The file numbers of Visual Basic's run-time belong to the assembly
-    ''' that opens them, so a file for SaveAutoDeskModel is opened here.
-    ''' </summary>
-    Friend Sub WriteEXRFile(ByVal FileName As String)
-        Dim FileNumber As Integer = FreeFile()
-        FileOpen(FileNumber, FileName, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockWrite)
-        Try
-            SaveAutoDeskModel(FileNumber)
-        Finally
-            FileClose(FileNumber)
-        End Try
-    End Sub
-
     Private Sub CopySectionChoices(ByVal chosen As SortedDictionary(Of String, PairStrings), ByVal into As SortedDictionary(Of String, PairStrings))
         into.Clear()
         For Each kvp As KeyValuePair(Of String, PairStrings) In chosen

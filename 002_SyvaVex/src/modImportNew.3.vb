@@ -235,6 +235,7 @@ Partial Module modImportNew
             FillETABSSectionNameFloor(TotEtabsSectionNames, EtabsSectionNames, ETABSSections, matNos, Thicknesses)
 
             NumberZENLELIXFloorSections = TotEtabsSectionNames
+            NumberETABSFloorSections = TotEtabsSectionNames
 
             ' Section arrays are 1-based, so index 0 is never used.
             ReDim ZENLELIXFloorSections(NumberZENLELIXFloorSections)
@@ -523,6 +524,7 @@ NextLooop:
             FillETABSSectionNameWalls(TotEtabsSectionNames, EtabsSectionNames, ETABSSections, matNos, Thicknesses)
 
             NumberZENLELIXWallSections = TotEtabsSectionNames
+            NumberETABSWallSections = TotEtabsSectionNames
 
             ReDim ZENLELIXWallSections(NumberZENLELIXWallSections)
             ReDim ZENLELIXWallSectionXRefrence(NumberZENLELIXWallSections)

@@ -114,6 +114,7 @@ Partial Module modImportNew
     ' at least one section got mapped to the project
 
     Public NumberZENLELIXFloorSections As Integer
+    Public NumberETABSFloorSections As Integer ' the model's own; a mapping change appends Revit names after them
     Public ZENLELIXFloorSections() As String
     Public ZENLELIXFloorSectionXRefrence() As Integer
     ''' <summary>
@@ -123,6 +124,7 @@ Partial Module modImportNew
     Public ZENLELIXFloorFamilySymbol() As FloorType
 
     Public NumberZENLELIXWallSections As Integer
+    Public NumberETABSWallSections As Integer ' the model's own; a mapping change appends Revit names after them
     Public ZENLELIXWallSections() As String
     Public ZENLELIXWallSectionXRefrence() As Integer
     ''' <summary>

@@ -263,12 +263,11 @@ Partial Public Structure S_AutoDeskModel
 
       Dim index As Integer = 0
       Dim lt As Integer = 0
-      ' Versions 3 and 4 match by id only. An object number of -2 is reported as not found (0).
+      ' Versions 3 and 4 match by id only.
       If VersionNo = 3 Or VersionNo = 4 Then
          If rvtLinesIDsToIndices.ContainsKey(id) Then
             index = rvtLinesIDsToIndices(id)
             lt = RevitLines(index).LineType
-            If LineObjectNo(index) = -2 Then Return 0
             wasMeshed = wasLineMeshed(id, uniqueId, etabsGuid, lt)
             Return index
          Else
@@ -310,8 +309,8 @@ Partial Public Structure S_AutoDeskModel
    Public Function wasLineErased(ByVal index As Integer, ByVal id As Integer, ByVal uniqueId As String, ByVal etabsGuid As String) As Boolean
 
       If VersionNo = 3 Or VersionNo = 4 Then
-         ' Versions 3 and 4 mark an erased line by object number -1.
-         Return index > 0 AndAlso LineObjectNo(index) = -1
+         ' Versions 3 and 4 mark an erased line by a negative object number (-2 when erased in ETABS).
+         Return index > 0 AndAlso LineObjectNo(index) < 0
       End If
 
       ' When only a selection was exported, absence cannot mean deletion, so nothing is reported
@@ -597,9 +596,7 @@ Partial Public Structure S_AutoDeskModel
       If VersionNo = 3 Or VersionNo = 4 Then
          If rvtFloorsIDsToIndices.ContainsKey(id) Then
             index = rvtFloorsIDsToIndices(id)
-            ' Versions 3 and 4 match floors by id only. An object number of -2 is reported as not
-            ' found.
-            If FloorAreaObjectNo(index) = -2 Then Return 0
+            ' Versions 3 and 4 match floors by id only.
             wasMeshed = wasFloorMeshed(id, uniqueId, etabsGuid)
             Return index
          Else

@@ -14,10 +14,10 @@ Partial Module modVer3
         ''' <param name="etabsGuid">input - the ETABS guid of the floor to check</param>
         ''' <returns>Boolean - whether the floor was erased</returns>
         Public Function wasFloorErased(ByVal index As Integer, ByVal id As Integer, ByVal uniqueId As String, ByVal etabsGuid As String) As Boolean
-            ' Versions 3 and 4 keep the erase state in FloorAreaObjectNo, where -1 marks an erased
-            ' floor. Index 0 means no floor was found, so it is never reported as erased.
+            ' Versions 3 and 4 keep the erase state in FloorAreaObjectNo, where a negative number marks
+            ' an erased floor. Index 0 means no floor was found, so it is never reported as erased.
             If (VersionNo = 3) Or (VersionNo = 4) Then
-                Return index > 0 AndAlso FloorAreaObjectNo(index) = -1
+                Return index > 0 AndAlso FloorAreaObjectNo(index) < 0
             ElseIf SelectedObjectOnly Then
                 ' When only selected objects are exchanged, no floor is reported as erased,
                 ' whatever the deleted sets hold.
@@ -169,12 +169,6 @@ Partial Module modVer3
             If (VersionNo = 3) Or (VersionNo = 4) Then
                 If rvtWallsIDsToIndices.ContainsKey(id) Then
                     ObjectIndex = rvtWallsIDsToIndices(id)
-                    If WallAreaObjectNo(ObjectIndex) = -2 Then  'Erased in ETABS
-                        ' Return Nothing from an Integer function gives 0, the not-found index. On
-                        ' these early returns wasMeshed is not assigned and keeps the caller's
-                        ' value.
-                        Return Nothing
-                    End If
                     wasMeshed = wasWallMeshed(id, uniqueId, etabsGuid)
                     Return ObjectIndex
                 Else
@@ -220,7 +214,7 @@ Partial Module modVer3
         ''' <returns>Boolean - whether the wall was erased</returns>
         Public Function wasWallErased(ByVal index As Integer, ByVal id As Integer, ByVal uniqueId As String, ByVal etabsGuid As String) As Boolean
             If (VersionNo = 3) Or (VersionNo = 4) Then
-                Return index > 0 AndAlso WallAreaObjectNo(index) = -1
+                Return index > 0 AndAlso WallAreaObjectNo(index) < 0
             ElseIf SelectedObjectOnly Then
                 Return False
             Else

@@ -47,14 +47,14 @@ Partial Module modVer3
 
         For n = 1 To AutoDeskModel.NumberRevitLines
             FilePut(fn, AutoDeskModel.RevitLines(n))
-            ' An Integer 0 (four bytes) follows each line record, as after walls through area
-            ' loads, so the reader must skip it.
-            FilePut(fn, 0)
+            ' Each record is followed by its object number (0 from the host's side), as walls
+            ' through area loads are; grids and footings get a 0.
+            FilePut(fn, AutoDeskModel.LineObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitWalls
             FilePut(fn, AutoDeskModel.RevitWalls(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.WallAreaObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitGrids
@@ -64,7 +64,7 @@ Partial Module modVer3
 
         For n = 1 To AutoDeskModel.NumberRevitFloors
             FilePut(fn, AutoDeskModel.RevitFloors(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.FloorAreaObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitFootings
@@ -80,32 +80,32 @@ Partial Module modVer3
 
         For n = 1 To AutoDeskModel.NumberRevitMaterials
             FilePut(fn, AutoDeskModel.RevitMaterials(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.MaterialObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitLoadCases
             FilePut(fn, AutoDeskModel.RevitLoadCases(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.LoadCaseObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitLoadCombos
             FilePut(fn, AutoDeskModel.RevitLoadCombos(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.LoadComboObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitPointLoads
             FilePut(fn, AutoDeskModel.RevitPointLoads(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.PointLoadObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitLineLoads
             FilePut(fn, AutoDeskModel.RevitLineLoads(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.LineLoadObjectNo(n))
         Next n
 
         For n = 1 To AutoDeskModel.NumberRevitAreaLoads
             FilePut(fn, AutoDeskModel.RevitAreaLoads(n))
-            FilePut(fn, 0)
+            FilePut(fn, AutoDeskModel.AreaLoadObjectNo(n))
         Next n
 
     End Sub

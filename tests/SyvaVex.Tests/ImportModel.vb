@@ -49,7 +49,7 @@ Module ImportModel
 
     ''' <summary>
     ''' The model of the job: two levels, two grids, a steel and a concrete column, a beam (its
-    ''' section name padded as the analysis program writes it), a brace, a wall with an opening, a
+    ''' section name padded as the analysis program writes it), a brace, two walls (one with an opening), a
     ''' floor with an opening, two materials, two load cases, a point, a line and an area load and a
     ''' combination. Lengths in ft, forces in kip.
     ''' </summary>
@@ -67,7 +67,7 @@ Module ImportModel
             .RevitGrids(1) = ExrGrid("A", 0, -5, 0, 15)
             .RevitGrids(2) = ExrGrid("B", 20, -5, 20, 15)
             .NumberRevitMaterials = 2
-            ReDim .RevitMaterials(2)
+            ReDim .RevitMaterials(2), .MaterialObjectNo(2)
             .RevitMaterials(1) = ExrMat("4000Psi", 1, 519119.5)
             .RevitMaterials(1).ConcreteCompression = 576
             .RevitMaterials(2) = ExrMat("A992Fy50", 2, 4176000)
@@ -82,8 +82,9 @@ Module ImportModel
             .RevitLines(2).Section.Parameters(2) = ExrParam("h", 1.5)
             .RevitLines(3) = ExrFrame("B1", 0, 0, 12, 20, 0, 12, "W12X26   ", "", 2)
             .RevitLines(4) = ExrFrame("D1", 0, 0, 0, 20, 0, 12, "W14X30", "", 2)
-            .NumberRevitWalls = 2
-            ReDim .RevitWalls(2), .WallAreaObjectNo(2)
+            .NumberRevitWalls = 3
+            ReDim .RevitWalls(3), .WallAreaObjectNo(3)
+            .RevitWalls(3) = ExrWall("W2", 2, {30, 30, 30, 30}, {0, 10, 10, 0}, {0, 0, 12, 12})
             .RevitWalls(1) = ExrWall("W1", 1, {0, 20, 20, 0}, {10, 10, 10, 10}, {0, 0, 12, 12})
             .RevitWalls(2) = ExrWall("W1 opening", -9999, {8, 12, 12, 8}, {10, 10, 10, 10}, {2, 2, 8, 8})
             .NumberRevitFloors = 2
@@ -108,6 +109,30 @@ Module ImportModel
             .RevitLoadCombos(1) = New rvtLoadCombos With {.GUIDS = ExrGuids(), .Name = "1.2D+1.6L", .NumberLoadCases = 2,
                 .LoadCases = {"", "DEAD", "LIVE"}, .LoadCaseNos = {"", "1", "2"}, .Factors = {0, 1.2, 1.6}}
         End With
+    End Sub
+
+    ''' <summary>
+    ''' Writes AutoDeskModel with the project's SaveAutoDeskModel. Visual Basic's file numbers belong
+    ''' to the assembly that opened them, so the open file is handed to SyvaVex's table for the call.
+    ''' </summary>
+    Sub WriteExr(ByVal fileName As String)
+        File.Delete(fileName)
+        Dim fn = FreeFile()
+        FileOpen(fn, fileName, OpenMode.Binary, OpenAccess.Write)
+        Dim pd = GetType(FileSystem).Assembly.GetType("Microsoft.VisualBasic.CompilerServices.ProjectData")
+        Dim project = pd.GetMethod("GetProjectData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        Dim files = Function(a As Reflection.Assembly)
+                        Dim d = pd.GetMethod("GetAssemblyData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(project, {a})
+                        Return CType(d.GetType().GetField("m_Files").GetValue(d), ArrayList)
+                    End Function
+        Dim theirs = files(GetType(Class5).Assembly)
+        theirs(fn) = files(GetType(ImportModel).Assembly)(fn)
+        Try
+            SaveAutoDeskModel(fn)
+        Finally
+            theirs(fn) = Nothing
+            FileClose(fn)
+        End Try
     End Sub
 
     Function ExrGuids() As StrGUIDS

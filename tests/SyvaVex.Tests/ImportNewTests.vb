@@ -37,7 +37,7 @@ Public Class ImportNewTests
     <Fact>
     Public Sub ImportsTheModelIntoANewProject()
         FillExrModel()
-        modImport.WriteEXRFile(exr)
+        WriteExr(exr)
         Dim result As Result
         Import(exr, result)
 
@@ -55,7 +55,7 @@ Public Class ImportNewTests
         ' The brace's section is in the library's catalog only.
         Dim brace = Instances(StructuralType.Brace).Single()
         Assert.Equal("W-Wide Flange:W14X30", brace.Symbol.Family.Name & ":" & brace.Symbol.Name)
-        Assert.Equal("WALL6", OfClass(Of Wall)(doc).Single().WallType.Name)
+        Assert.Equal({"WALL6", "WALL6"}, OfClass(Of Wall)(doc).Select(Function(w) w.WallType.Name))
         Dim floor = OfClass(Of Floor)(doc).Single()
         Assert.Equal(2, OfClass(Of Opening)(doc).Count)
         Assert.Contains(OfClass(Of Opening)(doc), Function(o) o.BoundaryCurves IsNot Nothing AndAlso o.BoundaryCurves.Size = 4)
@@ -78,7 +78,7 @@ Public Class ImportNewTests
     Public Sub RejectsVersionsItCannotRead(ByVal version As Integer, ByVal said As String)
         FillExrModel()
         AutoDeskModel.VersionNo = version
-        modImport.WriteEXRFile(exr)
+        WriteExr(exr)
         Dim before = OfClass(Of Element)(doc).Count
         Dim result As Result
         Dim texts = Import(exr, result)
@@ -104,7 +104,7 @@ Public Class ImportNewTests
     <Fact>
     Public Sub TheFrameMappingChoiceIsCreated()
         FillExrModel()
-        modImport.WriteEXRFile(exr)
+        WriteExr(exr)
         Dim result As Result
         Import(exr, result,
                Press("frmUpdate", "Frame Sections ..."),

@@ -1,0 +1,105 @@
+Imports Autodesk.Revit.DB
+Imports Autodesk.Revit.DB.Structure
+Imports Autodesk.Revit.UI
+Imports SyvaVex
+Imports SyvaVex.modVer3
+
+''' <summary>
+''' The import that updates a project (Class2), through the routine its Execute runs once the
+''' licence is held: the export tests' stand-in model is exported with the export job, the .EXR is
+''' changed as the analysis program would, and imported into the same project.
+''' </summary>
+<Collection("SyvaVex")>
+Public Class ImportUpdateTests
+    Private Const K As Double = 1000 * 4.44822162 * 3.28084
+    Private ReadOnly app As UIApplication = ExportModel.NewProject()
+    Private ReadOnly doc As Document = app.ActiveUIDocument.Document
+    Private ReadOnly folder As String = Path.GetDirectoryName(doc.PathName)
+    Private ReadOnly exr As String = Path.Combine(folder, "Changed.EXR")
+    Private ReadOnly ids As List(Of Integer)
+
+    Public Sub New()
+        ' The families the host's project holds belong to their categories.
+        For Each f In OfClass(Of Family)(doc)
+            f.FamilyCategory = doc.Settings.Categories.Item(If(f.Name.EndsWith("Column"), BuiltInCategory.OST_StructuralColumns,
+                                                               If(f.Name.StartsWith("Footing"), BuiltInCategory.OST_StructuralFoundation, BuiltInCategory.OST_StructuralFraming)))
+        Next
+        ids = OfClass(Of Element)(doc).Select(Function(e) e.Id.IntegerValue).ToList()
+        ' The export's save dialog keeps its proposed name, the project's.
+        Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, False, False, Path.Combine(folder, "Tower.exr")))
+        Assert.True(modImport.ReadEXRFile(Path.Combine(folder, "Tower.exr")))
+    End Sub
+
+    Private Function Run(ParamArray steps() As KeyValuePair(Of String, Func(Of Form, Boolean))) As Result
+        WriteExr(exr)
+        Dim data As New ExternalCommandData(app)
+        Dim r As Result
+        Answering(Sub()
+                      SetRevitApplication(app)
+                      SetFormCancelled(False)
+                      r = modImport.ImportFromEXR(data, False)
+                  End Sub, exr, steps)
+        Return r
+    End Function
+
+    Private Function LineAt(ByVal x As Double, ByVal y As Double, ByVal type As Integer) As Integer
+        Return Enumerable.Range(1, AutoDeskModel.NumberRevitLines).Single(Function(i) AutoDeskModel.RevitLines(i).LineType = type AndAlso Math.Abs(AutoDeskModel.RevitLines(i).x1 - x) < 0.01 AndAlso Math.Abs(AutoDeskModel.RevitLines(i).y1 - y) < 0.01)
+    End Function
+
+    Private Function WallAt(ByVal x As Double) As Integer
+        Return Enumerable.Range(1, AutoDeskModel.NumberRevitWalls).Single(Function(i) Not AutoDeskModel.RevitWalls(i).isOpeningProp AndAlso Math.Abs(AutoDeskModel.RevitWalls(i).X(1) - x) < 0.01)
+    End Function
+
+    Private Function Instances(ByVal type As StructuralType) As List(Of FamilyInstance)
+        Return OfClass(Of FamilyInstance)(doc).Where(Function(f) f.StructuralType = type).ToList()
+    End Function
+
+    Private Function WallIdAt(ByVal x As Double) As ElementId
+        Return OfClass(Of Wall)(doc).Single(Function(w) Math.Abs(CType(w.Location, LocationCurve).Curve.GetEndPoint(0).X - x) < 0.01).Id
+    End Function
+
+    <Fact>
+    Public Sub UpdatesTheProjectFromTheChangedModel()
+        Dim column = Instances(StructuralType.Column).Single(Function(c) CType(c.Location, LocationPoint).Point.X > 10)
+        Dim beam = Instances(StructuralType.Beam).Single(Function(b) CType(b.Location, LocationCurve).Curve.GetEndPoint(0).Y < 1)
+        Dim w30 = CType(doc.GetElement(WallIdAt(30)), Wall)
+        Dim w40 = WallIdAt(40)
+        Dim load = OfClass(Of LineLoad)(doc).Single(Function(l) l.StartPoint.Y < 1)
+        With AutoDeskModel
+            Dim c = LineAt(20, 0, 1)
+            .RevitLines(c).x1 += 2
+            .RevitLines(c).x2 += 2
+            .RevitLines(LineAt(0, 0, 2)).Section.Name = "HSS6X6X1/2"
+            .RevitWalls(WallAt(30)).Thickness = 1
+            .WallAreaObjectNo(WallAt(40)) = -2
+            Dim ll = Enumerable.Range(1, .NumberRevitLineLoads).Single(Function(i) .RevitLineLoads(i).ID = load.Id.IntegerValue)
+            .RevitLineLoads(ll).Fzi = -4
+            .RevitLineLoads(ll).Fzj = -4
+            .NumberRevitLines += 1
+            ReDim Preserve .RevitLines(.NumberRevitLines), .LineObjectNo(.NumberRevitLines)
+            .RevitLines(.NumberRevitLines) = ExrFrame("B3", 0, 5, 12, 20, 5, 12, "16 x 30", "", 0)
+            .RevitLines(.NumberRevitLines).ID = -1 ' new in the analysis program
+            .NumberRevitLoadCombos += 1
+            ReDim Preserve .RevitLoadCombos(.NumberRevitLoadCombos), .LoadComboObjectNo(.NumberRevitLoadCombos)
+            .RevitLoadCombos(.NumberRevitLoadCombos) = New rvtLoadCombos With {.GUIDS = ExrGuids(), .Name = "D+L", .NumberLoadCases = 2,
+                .LoadCases = {"", "Dead", "Live"}, .LoadCaseNos = {"", "1", "2"}, .Factors = {0, 1, 1}}
+        End With
+
+        Assert.Equal(Result.Succeeded, Run(AnswerWith("frmUpdate", Function(f)
+                                                                        CType(f, frmUpdate).UpdateBothRadioButton.Checked = True
+                                                                        Return ClickOn(f, "OK")
+                                                                    End Function), Press("FrmStatus")))
+
+        ' Moved and changed elements keep their ids; the erased wall is gone, the new beam added.
+        Assert.Equal(New XYZ(22, 0, 0).ToString(), CType(column.Location, LocationPoint).Point.ToString())
+        Assert.Equal("HSS6X6X1/2", beam.Symbol.Name)
+        Assert.Equal(1.0, w30.WallType.GetCompoundStructure().GetLayers().Max(Function(l) l.Width), 3)
+        Assert.Equal(ids.Where(Function(i) i <> w40.IntegerValue), ids.Where(Function(i) doc.GetElement(New ElementId(i)) IsNot Nothing))
+        Assert.Equal(-4 * K, load.Force1.Z, 3)
+        Assert.Contains(Instances(StructuralType.Beam), Function(b) CType(b.Location, LocationCurve).Curve.GetEndPoint(0).Y = 5)
+        Assert.Contains("D+L", OfClass(Of LoadCombination)(doc).Select(Function(l) l.Name))
+        Dim log = File.ReadAllText(Path.Combine(folder, "Tower.EXRlog"))
+        Assert.Contains("Deleted Walls for element " & w40.IntegerValue, log)
+        Assert.Contains("Moved", log)
+    End Sub
+End Class
