@@ -436,7 +436,8 @@ Partial Module modImport
             If updatedName Then wallTypeName = zenlelixSectDesignName
 
             ' A type already cached for this section is reused, and no new type is made. A cached
-            ' Nothing falls through and duplicates using the name chosen above.
+            ' Nothing duplicates under the section's name; a wall with no section keeps the name
+            ' chosen above.
             If WallNumber > 0 AndAlso ZENLELIXWallSectionXRefrence(ZENLELIXWallFamilySymbolPointer(WallNumber)) > 0 Then
                 Dim vWallType As WallType = ZENLELIXWallFamilySymbol(ZENLELIXWallSectionXRefrence(ZENLELIXWallFamilySymbolPointer(WallNumber)))
                 If vWallType IsNot Nothing Then
@@ -446,7 +447,6 @@ Partial Module modImport
                     End If
                     Exit Sub
                 End If
-            Else
                 wallTypeName = ZENLELIXWallSections(ZENLELIXWallSectionXRefrence(ZENLELIXWallFamilySymbolPointer(WallNumber)))
             End If
             Dim nameWithDesign As String = ""

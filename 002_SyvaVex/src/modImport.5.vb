@@ -93,7 +93,7 @@ Partial Module modImport
                     End If
                     UpdateFloorDirectionThicknessAndSection = True
                     Exit Function
-                Else
+                ElseIf sect > 0 Then
                     ' When no cached type is found, the new name comes from the section table
                     ' through the same two lookups.
                     newname = ZENLELIXFloorSections(ZENLELIXFloorSectionXRefrence(ZENLELIXFloorFamilySymbolPointer(FloorNumber)))

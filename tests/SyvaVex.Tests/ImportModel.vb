@@ -168,7 +168,7 @@ Module ImportModel
     End Function
 
     ' Walls and floors carry a design name as their first parameter (empty: the section name serves).
-    Private Function Named(ByVal s As rvtSection) As rvtSection
+    Function Named(ByVal s As rvtSection) As rvtSection
         s.NumberParameters = 1
         s.Parameters = {ExrParam("", 0), ExrParam("Name", 0)}
         Return s

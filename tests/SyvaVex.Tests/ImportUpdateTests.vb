@@ -58,6 +58,15 @@ Public Class ImportUpdateTests
         Return OfClass(Of Wall)(doc).Single(Function(w) Math.Abs(CType(w.Location, LocationCurve).Curve.GetEndPoint(0).X - x) < 0.01).Id
     End Function
 
+    ' In the model, the column at x = 20 moves 2 ft and the wall at x = 40 is erased.
+    Private Function MoveTheColumnAndEraseTheWall() As FamilyInstance
+        Dim c = LineAt(20, 0, 1)
+        AutoDeskModel.RevitLines(c).x1 += 2
+        AutoDeskModel.RevitLines(c).x2 += 2
+        AutoDeskModel.WallAreaObjectNo(WallAt(40)) = -2
+        Return Instances(StructuralType.Column).Single(Function(f) CType(f.Location, LocationPoint).Point.X > 10)
+    End Function
+
     <Fact>
     Public Sub UpdatesTheProjectFromTheChangedModel()
         Dim column = Instances(StructuralType.Column).Single(Function(c) CType(c.Location, LocationPoint).Point.X > 10)
@@ -101,5 +110,60 @@ Public Class ImportUpdateTests
         Dim log = File.ReadAllText(Path.Combine(folder, "Tower.EXRlog"))
         Assert.Contains("Deleted Walls for element " & w40.IntegerValue, log)
         Assert.Contains("Moved", log)
+    End Sub
+
+    ''' <summary>
+    ''' A wall whose thickness changed takes the type chosen for its section in frmWallMapping; the
+    ''' dialog, opened again, lists the model's sections only. The other dialogs of frmUpdate open.
+    ''' </summary>
+    <Fact>
+    Public Sub TheWallMappingChoiceIsTheChangedWallsType()
+        Dim concrete8 = OfClass(Of WallType)(doc).Single()
+        concrete8.Duplicate("Shear 12""")
+        Dim w30 = CType(doc.GetElement(WallIdAt(30)), Wall)
+        AutoDeskModel.RevitWalls(WallAt(30)).Section = Named(AutoDeskModel.RevitWalls(WallAt(30)).Section)
+        AutoDeskModel.RevitWalls(WallAt(30)).Section.Name = "W12"
+        AutoDeskModel.RevitWalls(WallAt(30)).Thickness = 1
+        Dim rows As New List(Of String)
+        Dim choose = Function(f As Form)
+                         Dim grid = CType(f, frmWallMapping).dgv
+                         rows.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).Value)))
+                         If rows.Count <= 2 Then grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells(0).Value) = "W12").Cells(1).Value = "Shear 12"""
+                         Return ClickOn(f, "OK")
+                     End Function
+
+        Assert.Equal(Result.Succeeded, Run(Press("frmUpdate", "Wall Sections ..."), AnswerWith("frmWallMapping", choose),
+                                           Press("frmUpdate", "Wall Sections ..."), AnswerWith("frmWallMapping", choose),
+                                           Press("frmUpdate", "Floor Sections ..."), Press("frmFloorMapping"),
+                                           AnswerWith("frmUpdate", Function(f)
+                                                                       f.BeginInvoke(New MethodInvoker(AddressOf CType(f, frmUpdate).AboutToolStripMenuItem.PerformClick))
+                                                                       Return True
+                                                                   End Function), Press("frmAbout"),
+                                           Press("frmUpdate"), Press("FrmStatus")))
+
+        Assert.Equal({"W12", "Concrete 8""", "W12", "Concrete 8"""}, rows)
+        Assert.Equal("Shear 12""", w30.WallType.Name)
+    End Sub
+
+    ''' <summary>With "selected objects only", the elements left out of the selection stay as they are.</summary>
+    <Fact>
+    Public Sub OnlyTheSelectionIsTouched()
+        Dim column = MoveTheColumnAndEraseTheWall()
+        app.ActiveUIDocument.Selection.SetElementIds({column.Id})
+
+        Assert.Equal(Result.Succeeded, Run(Press("frmUpdate"), Press("FrmStatus")))
+
+        Assert.Equal(22.0, CType(column.Location, LocationPoint).Point.X, 3)
+        Assert.NotNull(doc.GetElement(WallIdAt(40)))
+    End Sub
+
+    <Fact>
+    Public Sub CancelInFrmUpdateChangesNothing()
+        Dim column = MoveTheColumnAndEraseTheWall()
+
+        Assert.Equal(Result.Cancelled, Run(Press("frmUpdate", "Cancel")))
+
+        Assert.Equal(20.0, CType(column.Location, LocationPoint).Point.X, 3)
+        Assert.Equal(ids, OfClass(Of Element)(doc).Select(Function(e) e.Id.IntegerValue))
     End Sub
 End Class
