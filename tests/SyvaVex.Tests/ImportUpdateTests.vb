@@ -166,4 +166,33 @@ Public Class ImportUpdateTests
         Assert.Equal(20.0, CType(column.Location, LocationPoint).Point.X, 3)
         Assert.Equal(ids, OfClass(Of Element)(doc).Select(Function(e) e.Id.IntegerValue))
     End Sub
+
+    ''' <summary>
+    ''' A beam the analysis program meshed into two pieces: the Objects dialog lists it, and with
+    ''' "delete and create the meshed ones" the beam is replaced by its pieces.
+    ''' </summary>
+    <Fact>
+    Public Sub AMeshedBeamIsReplacedByItsPieces()
+        Dim beam = Instances(StructuralType.Beam).Single(Function(b) CType(b.Location, LocationCurve).Curve.GetEndPoint(0).Y > 5)
+        With AutoDeskModel
+            Dim b = LineAt(0, 10, 2)
+            .NumberRevitLines += 1
+            ReDim Preserve .RevitLines(.NumberRevitLines), .LineObjectNo(.NumberRevitLines)
+            .RevitLines(.NumberRevitLines) = .RevitLines(b)
+            .RevitLines(b).x2 = 10
+            .RevitLines(.NumberRevitLines).x1 = 10
+            .LineObjectNo(b) = 1
+            .LineObjectNo(.NumberRevitLines) = 2
+        End With
+
+        Assert.Equal(Result.Succeeded, Run(Press("frmUpdate", "Objects ..."), Press("frmObjectMapping"),
+                                           AnswerWith("frmUpdate", Function(f)
+                                                                       CType(f, frmUpdate).chkBeamBrace.Checked = True
+                                                                       Return ClickOn(f, "OK")
+                                                                   End Function), Press("FrmStatus")))
+
+        Assert.Null(doc.GetElement(beam.Id))
+        Assert.Equal({"(0, 10, 12)-(10, 10, 12)", "(10, 10, 12)-(20, 10, 12)"}, Instances(StructuralType.Beam).Select(Function(x) CType(x.Location, LocationCurve).Curve).
+                     Where(Function(c) c.GetEndPoint(0).Y > 5).Select(Function(c) String.Format("({0}, {1}, {2})-({3}, {4}, {5})", c.GetEndPoint(0).X, c.GetEndPoint(0).Y, c.GetEndPoint(0).Z, c.GetEndPoint(1).X, c.GetEndPoint(1).Y, c.GetEndPoint(1).Z)).OrderBy(Function(t) t))
+    End Sub
 End Class
