@@ -80,8 +80,8 @@ namespace Autodesk.Revit.DB
 
     public partial class Grid : Element
     {
-        internal Grid(Curve curve) { Curve = curve; }
-        public Curve Curve { get; private set; }
+        internal Grid(Curve curve) { Location = new LocationCurve(curve); }
+        public Curve Curve { get { return ((LocationCurve)Location).Curve; } }
         public bool IsCurved { get { return Curve is Arc; } }
     }
 
