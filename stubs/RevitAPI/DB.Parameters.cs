@@ -5,6 +5,8 @@ using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Text.RegularExpressions;
+using static Autodesk.Revit.DB.BuiltInParameter;
 
 namespace Autodesk.Revit.DB
 {
@@ -26,12 +28,45 @@ namespace Autodesk.Revit.DB
             Definition = definition;
             BuiltIn = builtIn;
             this.owner = owner;
+            StorageType = builtIn == INVALID ? StorageType.None : StorageOf(builtIn);
+        }
+
+        // A built-in parameter has its storage type from the start, as the add-in reads and writes it; those not
+        // listed hold doubles. The raw numbers are load and load case flags and a load's ETABS GUID.
+        private static readonly BuiltInParameter[] Ids = { ELEM_CATEGORY_PARAM, FAMILY_BASE_LEVEL_PARAM, FAMILY_TOP_LEVEL_PARAM,
+            INSTANCE_REFERENCE_LEVEL_PARAM, LOAD_CASE_CATEGORY, LOAD_CASE_ID, SCHEDULE_BASE_LEVEL_PARAM, SCHEDULE_TOP_LEVEL_PARAM,
+            STRUCTURAL_MATERIAL_PARAM, WALL_BASE_CONSTRAINT, WALL_HEIGHT_TYPE };
+        private static readonly BuiltInParameter[] Integers = { ELEM_STRUCTURAL_MATERIAL_CLASS_PARAM, PHY_MATERIAL_PARAM_BEHAVIOR,
+            PHY_MATERIAL_PARAM_LIGHT_WEIGHT, PHY_MATERIAL_PARAM_STRUCTURAL_ASSET_CLASS, SLANTED_COLUMN_TYPE_PARAM,
+            STRUCTURAL_MATERIAL_PARAM_LIGHT_WEIGHT_CONCRETE, STRUCTURAL_MATERIAL_TYPE_PARAM, YZ_JUSTIFICATION, Y_JUSTIFICATION,
+            Z_JUSTIFICATION, (BuiltInParameter)(-1015001), (BuiltInParameter)(-1015003), (BuiltInParameter)(-1015253) };
+        private static readonly BuiltInParameter[] Strings = { BEAM_CAMBER_PARAM, BEAM_STUDS_PARAM, STRUCTURAL_CAMBER,
+            STRUCTURAL_NUMBER_OF_STUDS, (BuiltInParameter)(-1015083) };
+
+        // The name a built-in parameter goes by where the add-in reads it by name: the analytical releases
+        // (written by BuiltInParameter, read as "Start Frame Detailing", "Column Top Fx" ...).
+        internal static string NameOf(BuiltInParameter p)
+        {
+            Match m = Regex.Match(p.ToString(), "^STRUCTURAL_(START|END|TOP)_RELEASE_(TYPE|[FM][XYZ])$");
+            if (!m.Success) return p.ToString();
+            string end = m.Groups[1].Value, what = m.Groups[2].Value;
+            return (end == "START" ? "Start Frame " : end == "END" ? "End Frame " : "Column Top ") + (what == "TYPE" ? "Detailing" : what[0] + what.Substring(1).ToLower());
+        }
+
+        internal static readonly Dictionary<string, BuiltInParameter> Named =
+            Enum.GetValues(typeof(BuiltInParameter)).Cast<BuiltInParameter>().Where(p => NameOf(p) != p.ToString()).ToDictionary(NameOf);
+
+        private static StorageType StorageOf(BuiltInParameter p)
+        {
+            if (Ids.Contains(p)) return StorageType.ElementId;
+            if (Integers.Contains(p) || p.ToString().Contains("_RELEASE_")) return StorageType.Integer;
+            return Strings.Contains(p) ? StorageType.String : StorageType.Double;
         }
 
         internal BuiltInParameter BuiltIn { get; private set; }
         public Definition Definition { get; private set; }
         public bool IsReadOnly { get { return false; } }
-        // A parameter takes the storage type of the first value set on it.
+        // A named parameter takes the storage type of the first value set on it.
         public StorageType StorageType { get; private set; }
 
         internal Parameter CopyFor(Element copy) { return new Parameter(Definition, BuiltIn, copy) { value = value, StorageType = StorageType }; }
@@ -39,7 +74,12 @@ namespace Autodesk.Revit.DB
         public double AsDouble() { return value is double || value is int ? Convert.ToDouble(value) : 0; }
         public int AsInteger() { return value is int ? (int)value : 0; }
         public string AsString() { return value as string; }
-        public ElementId AsElementId() { return value as ElementId ?? ElementId.InvalidElementId; }
+        // An element's category parameter gives the id of the category the element belongs to.
+        public ElementId AsElementId()
+        {
+            if (BuiltIn == ELEM_CATEGORY_PARAM) return owner.Category == null ? ElementId.InvalidElementId : owner.Category.Id;
+            return value as ElementId ?? ElementId.InvalidElementId;
+        }
 
         private bool Store(object v, StorageType t)
         {

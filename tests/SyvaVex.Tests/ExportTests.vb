@@ -71,6 +71,7 @@ Public Class ExportTests
             Assert.Equal({0.0, 30, 30, 30, 30}, .RevitWalls(1).X)
             Assert.Equal({0.0, 2, 4, 4, 2, 0}, .RevitFloors(3).X)
             Assert.Equal({"1.2D+1.6L", "Dead", "Live"}, {.RevitLoadCombos(1).Name, .RevitLoadCombos(1).LoadCases(1), .RevitLoadCombos(1).LoadCases(2)})
+            Assert.Equal(CInt(Autodesk.Revit.DB.BuiltInCategory.OST_Floors), .RevitLoadCases(2).Category)
             ' Forces leave in kip and ft: kip, kip-ft, kip/ft and kip/ft².
             Assert.Equal({-10.0, 5.0, -2.0, -3.0, -0.05}, {.RevitPointLoads(2).Fz, .RevitPointLoads(2).mx, .RevitLineLoads(1).Fzi, .RevitLineLoads(1).Fzj, .RevitAreaLoads(1).LoadZ}.Select(Function(v) Math.Round(v, 9)))
             Assert.Equal({"Live", "P1"}, {.RevitPointLoads(2).LoadCaseName, .RevitPointLoads(2).GUIDS.ETABSGUID})

@@ -45,6 +45,8 @@ Public Class ImportNewTests
         Assert.Equal({"Base 0", "Story1 12"}, OfClass(Of Level)(doc).OrderBy(Function(l) l.Elevation).Select(Function(l) l.Name & " " & l.Elevation))
         Assert.Equal({"A", "B"}, OfClass(Of Grid)(doc).Select(Function(g) g.Name).OrderBy(Function(n) n))
         Dim columns = Instances(StructuralType.Column)
+        Dim story1 = OfClass(Of Level)(doc).Single(Function(l) l.Name = "Story1").Id
+        Assert.All(columns, Sub(c) Assert.Equal(story1, c.Parameter(BuiltInParameter.FAMILY_TOP_LEVEL_PARAM).AsElementId()))
         Assert.Equal({"(0, 0) W10X49", "(20, 0) C12X18"}, columns.Select(Function(c) String.Format("({0}, {1}) {2}", CType(c.Location, LocationPoint).Point.X, CType(c.Location, LocationPoint).Point.Y, c.Symbol.Name)).OrderBy(Function(s) s))
         Dim concrete = columns.Single(Function(c) c.Symbol.Name = "C12X18").Symbol
         Assert.Equal(1.5, concrete.LookupParameter("h").AsDouble())
@@ -68,7 +70,10 @@ Public Class ImportNewTests
         Dim combo = OfClass(Of LoadCombination)(doc).Single()
         Assert.Equal("1.2D+1.6L", combo.Name)
         Assert.Equal({1.2, 1.6}, combo.Factor)
-        Assert.Contains("imported to create new Revit Structure project", File.ReadAllText(Path.Combine(folder, "Project1.EXRlog")))
+        ' Grids, releases, the columns' top levels and the floor's span are all written: the log warns of nothing.
+        Dim log = File.ReadAllText(Path.Combine(folder, "Project1.EXRlog"))
+        Assert.Contains("imported to create new Revit Structure project", log)
+        Assert.DoesNotContain("Warning", log)
         Assert.Contains("<AddNewFrame>", File.ReadAllText(Path.Combine(folder, "Project1.xml")))
     End Sub
 
