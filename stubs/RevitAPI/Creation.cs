@@ -126,7 +126,10 @@ namespace Autodesk.Revit.Creation
 
         public PointLoad NewPointLoad(XYZ point, XYZ force, XYZ moment, bool isHosted, PointLoadType symbol, object plane)
         {
-            return Doc.Add(new PointLoad(point, force, moment));
+            var load = Doc.Add(new PointLoad(point));
+            load.SetVector(force, PointLoad.Fx, PointLoad.Fy, PointLoad.Fz);
+            load.SetVector(moment, PointLoad.Mx, PointLoad.My, PointLoad.Mz);
+            return load;
         }
 
         // A slab of the document's first floor type, sloped along the slope arrow when one is given.

@@ -126,17 +126,16 @@ namespace Autodesk.Revit.DB.Structure
         }
     }
 
+    // A point load keeps its force and moment in its parameters, under the numbers the add-in writes them by.
     public partial class PointLoad : LoadBase
     {
-        internal PointLoad(XYZ point, XYZ force, XYZ moment)
-        {
-            Location = new LocationPoint(point);
-            Force = force;
-            Moment = moment;
-        }
+        internal const BuiltInParameter Fx = (BuiltInParameter)(-1010002), Fy = (BuiltInParameter)(-1010003), Fz = (BuiltInParameter)(-1010004),
+                                        Mx = (BuiltInParameter)(-1010005), My = (BuiltInParameter)(-1010006), Mz = (BuiltInParameter)(-1010007);
 
-        public XYZ Force { get; private set; }
-        public XYZ Moment { get; private set; }
+        internal PointLoad(XYZ point) { Location = new LocationPoint(point); }
+
+        public XYZ Force { get { return Vector(Fx, Fy, Fz); } }
+        public XYZ Moment { get { return Vector(Mx, My, Mz); } }
         public XYZ Point { get { return ((LocationPoint)Location).Point; } }
     }
 

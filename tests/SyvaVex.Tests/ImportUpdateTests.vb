@@ -73,7 +73,7 @@ Public Class ImportUpdateTests
         Dim beam = Instances(StructuralType.Beam).Single(Function(b) CType(b.Location, LocationCurve).Curve.GetEndPoint(0).Y < 1)
         Dim w30 = CType(doc.GetElement(WallIdAt(30)), Wall)
         Dim w40 = WallIdAt(40)
-        Dim load = OfClass(Of LineLoad)(doc).Single(Function(l) l.StartPoint.Y < 1)
+        Dim load = OfClass(Of PointLoad)(doc).Single(Function(l) l.Point.X < 1)
         With AutoDeskModel
             Dim c = LineAt(20, 0, 1)
             .RevitLines(c).x1 += 2
@@ -81,9 +81,7 @@ Public Class ImportUpdateTests
             .RevitLines(LineAt(0, 0, 2)).Section.Name = "HSS6X6X1/2"
             .RevitWalls(WallAt(30)).Thickness = 1
             .WallAreaObjectNo(WallAt(40)) = -2
-            Dim ll = Enumerable.Range(1, .NumberRevitLineLoads).Single(Function(i) .RevitLineLoads(i).ID = load.Id.IntegerValue)
-            .RevitLineLoads(ll).Fzi = -4
-            .RevitLineLoads(ll).Fzj = -4
+            .RevitPointLoads(Enumerable.Range(1, .NumberRevitPointLoads).Single(Function(i) .RevitPointLoads(i).ID = load.Id.IntegerValue)).Fz = -12
             .NumberRevitLines += 1
             ReDim Preserve .RevitLines(.NumberRevitLines), .LineObjectNo(.NumberRevitLines)
             .RevitLines(.NumberRevitLines) = ExrFrame("B3", 0, 5, 12, 20, 5, 12, "16 x 30", "", 0)
@@ -104,12 +102,13 @@ Public Class ImportUpdateTests
         Assert.Equal("HSS6X6X1/2", beam.Symbol.Name)
         Assert.Equal(1.0, w30.WallType.GetCompoundStructure().GetLayers().Max(Function(l) l.Width), 3)
         Assert.Equal(ids.Where(Function(i) i <> w40.IntegerValue), ids.Where(Function(i) doc.GetElement(New ElementId(i)) IsNot Nothing))
-        Assert.Equal(-4 * K, load.Force1.Z, 3)
+        Assert.Equal(-12 * K, load.Force.Z, 3)
         Assert.Contains(Instances(StructuralType.Beam), Function(b) CType(b.Location, LocationCurve).Curve.GetEndPoint(0).Y = 5)
         Assert.Contains("D+L", OfClass(Of LoadCombination)(doc).Select(Function(l) l.Name))
         Dim log = File.ReadAllText(Path.Combine(folder, "Tower.EXRlog"))
         Assert.Contains("Deleted Walls for element " & w40.IntegerValue, log)
         Assert.Contains("Moved", log)
+        Assert.Contains("Changed Point Load magnitude for element " & load.Id.IntegerValue & " ", log)
     End Sub
 
     ''' <summary>
