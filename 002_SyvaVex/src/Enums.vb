@@ -31,7 +31,8 @@ End Enum
 
 ''' <summary>
 ''' The point-load parameters that the update import reads and writes as BuiltInParameter values.
-''' Their values lie outside those the host's BuiltInParameter names elsewhere in the project.
+''' Their values lie outside those the host's BuiltInParameter names elsewhere in the project, but
+''' for the load case, which is LOAD_CASE_ID's.
 ''' </summary>
 Public Enum BuiltInParameterPointLoad
     STRUCTURAL_LOAD_TAG_PARAM = -1015083 ' the load tag that modImport.4 reads from line and area loads
@@ -41,5 +42,5 @@ Public Enum BuiltInParameterPointLoad
     STRUCTURAL_LOAD_MOMENT_X = -1010005
     STRUCTURAL_LOAD_MOMENT_Y = -1010006
     STRUCTURAL_LOAD_MOMENT_Z = -1010007
-    INSTANCE_STRUCT_USAGE_PARAM = -1010008
+    INSTANCE_STRUCT_USAGE_PARAM = -1015000 ' the load's load case: the number the creation sets it by, LOAD_CASE_ID
 End Enum

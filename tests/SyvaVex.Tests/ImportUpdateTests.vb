@@ -81,7 +81,9 @@ Public Class ImportUpdateTests
             .RevitLines(LineAt(0, 0, 2)).Section.Name = "HSS6X6X1/2"
             .RevitWalls(WallAt(30)).Thickness = 1
             .WallAreaObjectNo(WallAt(40)) = -2
-            .RevitPointLoads(Enumerable.Range(1, .NumberRevitPointLoads).Single(Function(i) .RevitPointLoads(i).ID = load.Id.IntegerValue)).Fz = -12
+            Dim p = Enumerable.Range(1, .NumberRevitPointLoads).Single(Function(i) .RevitPointLoads(i).ID = load.Id.IntegerValue)
+            .RevitPointLoads(p).Fz = -12
+            .RevitPointLoads(p).LoadCaseName = "Live"
             .NumberRevitLines += 1
             ReDim Preserve .RevitLines(.NumberRevitLines), .LineObjectNo(.NumberRevitLines)
             .RevitLines(.NumberRevitLines) = ExrFrame("B3", 0, 5, 12, 20, 5, 12, "16 x 30", "", 0)
@@ -103,6 +105,7 @@ Public Class ImportUpdateTests
         Assert.Equal(1.0, w30.WallType.GetCompoundStructure().GetLayers().Max(Function(l) l.Width), 3)
         Assert.Equal(ids.Where(Function(i) i <> w40.IntegerValue), ids.Where(Function(i) doc.GetElement(New ElementId(i)) IsNot Nothing))
         Assert.Equal(-12 * K, load.Force.Z, 3)
+        Assert.Equal("Live", load.LoadCaseName)
         Assert.Contains(Instances(StructuralType.Beam), Function(b) CType(b.Location, LocationCurve).Curve.GetEndPoint(0).Y = 5)
         Assert.Contains("D+L", OfClass(Of LoadCombination)(doc).Select(Function(l) l.Name))
         Dim log = File.ReadAllText(Path.Combine(folder, "Tower.EXRlog"))
