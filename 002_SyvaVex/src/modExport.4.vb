@@ -266,10 +266,10 @@ Partial Module modExport
 
                 Next
 
-                ' Length keeps its earlier value when the floor has no thickness parameter.
+                ' Thickness keeps its earlier value when the floor has no thickness parameter.
                 Dim lengthparam As Parameter = Floor.Parameter(BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM)
                 If Not lengthparam Is Nothing Then
-                    .Length = lengthparam.AsDouble()
+                    .Thickness = lengthparam.AsDouble()
                 End If
 
             End With

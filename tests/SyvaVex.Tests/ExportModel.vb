@@ -112,6 +112,7 @@ NotInheritable Class ExportModel
             New CompoundStructureLayer(0.5, MaterialFunctionAssignment.Structure, concrete.Id)}))
         For Each z In {12.0, 24.0}
             Dim f = c.NewFloor(Lines(P(0, 0, z), P(20, 0, z), P(20, 10, z), P(0, 10, z)), ft, If(z = 12, lv(1), lv(2)), True, XYZ.BasisZ)
+            f(BuiltInParameter.FLOOR_ATTR_THICKNESS_PARAM).Set(0.5)
             If z = 12 Then c.NewOpening(f, Lines(P(2, 2, z), P(4, 2, z), P(4, 4, z), P(2, 4, z)), True)
         Next
         Dim footing = NewSymbol(NewFamily("Footing-Rectangular"), "72 x 48 x 18", 0, 0)

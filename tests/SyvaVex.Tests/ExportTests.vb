@@ -68,6 +68,7 @@ Public Class ExportTests
             Assert.Equal({"Concrete 4000", "Steel A992"}, {.RevitMaterials(col.Section.MatNo).MaterialName, .RevitMaterials(brace.Section.MatNo).MaterialName})
             Assert.Equal({1, 2}, {.RevitMaterials(1).MaterialType, .RevitMaterials(2).MaterialType})
             Assert.Equal({"Concrete 8""", "Slab 6"""}, {.RevitWalls(1).Section.Name, .RevitFloors(2).Section.Name})
+            Assert.Equal(0.5, .RevitFloors(2).Thickness)
             Assert.Equal({0.0, 30, 30, 30, 30}, .RevitWalls(1).X)
             Assert.Equal({0.0, 2, 4, 4, 2, 0}, .RevitFloors(3).X)
             Assert.Equal({"1.2D+1.6L", "Dead", "Live"}, {.RevitLoadCombos(1).Name, .RevitLoadCombos(1).LoadCases(1), .RevitLoadCombos(1).LoadCases(2)})
