@@ -16,14 +16,8 @@ Public Class Class1
     ''' cases its loads need.
     ''' </summary>
     Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
-        Dim ending As Result
-        Try
-            If Not Class5.StartCommand(commandData, ending) Then Return ending
-        Catch ex As Exception
-            OverAllGlobalError(ex, "create new ETABS model")
-            Return Result.Succeeded
-        End Try
-        Return Class5.ExportToETABS(commandData, False, "Export to Create New ETABS SAFE or SAP2000 Model", "exported to create new ETABS model", "create new ETABS model")
+        Return Class5.RunCommand(commandData, "create new ETABS model", _
+                                 Function() Class5.ExportToETABS(commandData, False, "Export to Create New ETABS SAFE or SAP2000 Model", "exported to create new ETABS model", "create new ETABS model"))
     End Function
 
 End Class

@@ -15,14 +15,8 @@ Public Class Class2
     ''' then the import that clsZENLELIXNewModel also runs, updating the project's elements.
     ''' </summary>
     Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
-        Dim ending As Result
-        Try
-            If Not Class5.StartCommand(commandData, ending) Then Return ending
-        Catch ex As Exception
-            OverAllGlobalError(ex, "update Revit Structure project")
-            Return Result.Succeeded
-        End Try
-        Return ImportFromEXR(commandData, False)
+        Return Class5.RunCommand(commandData, "update Revit Structure project", _
+                                 Function() ImportFromEXR(commandData, False))
     End Function
 
 End Class

@@ -15,44 +15,42 @@ Public Class Class5
     ''' Runs the export: the shared start with the licence check, then ExportToETABS.
     ''' </summary>
     Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
-        Dim ending As Result
-        Try
-            If Not StartCommand(commandData, ending) Then Return ending
-        Catch ex As Exception
-            OverAllGlobalError(ex, "update ETABS model")
-            Return Result.Succeeded
-        End Try
-        Return ExportToETABS(commandData, True, "Export to Update Existing ETABS Model", "exported to update ETABS model", "update ETABS model")
+        Return RunCommand(commandData, "update ETABS model", _
+                          Function() ExportToETABS(commandData, True, "Export to Update Existing ETABS Model", "exported to update ETABS model", "update ETABS model"))
     End Function
 
     ''' <summary>
-    ''' The start that every command shares: version check, family-name mapping and licence.
-    ''' Returns True once the licence is held; otherwise ending holds what Execute returns.
+    ''' The start that every command shares: version check, family-name mapping and licence. Once
+    ''' the licence is held it runs the command's own work; otherwise it returns what the start
+    ''' gives. An error in the start is reported under operationName, and ends as Succeeded.
     ''' </summary>
-    Friend Shared Function StartCommand(ByVal commandData As ExternalCommandData, ByRef ending As Result) As Boolean
-        ' These flags are shared state, so they are reset before the dialogs can set them for
-        ' this run.
-        SharedFileDefined = False
-        FormCancelled = False
-        SetRevitApplication(commandData.Application)
-        ending = Result.Failed
-        If Not CheckMatchingRevitVersion(commandData) Then
-            Return False
-        End If
+    Friend Shared Function RunCommand(ByVal commandData As ExternalCommandData, ByVal operationName As String, ByVal work As Func(Of Result)) As Result
+        Try
+            ' These flags are shared state, so they are reset before the dialogs can set them for
+            ' this run.
+            SharedFileDefined = False
+            FormCancelled = False
+            SetRevitApplication(commandData.Application)
+            If Not CheckMatchingRevitVersion(commandData) Then
+                Return Result.Failed
+            End If
 
-        If Not InitializeInternationalToEnglishFamilyAndParameterDictionary() Then
-            Return False
-        End If
+            If Not InitializeInternationalToEnglishFamilyAndParameterDictionary() Then
+                Return Result.Failed
+            End If
 
-        InitializeLevel()
-        CheckOnLicense()
-        ' A licence error releases the licence and ends the command as Succeeded, not Failed.
-        If LicenseError() Then
-            ReleaseLicense()
-            ending = Result.Succeeded
-            Return False
-        End If
-        Return True
+            InitializeLevel()
+            CheckOnLicense()
+            ' A licence error releases the licence and ends the command as Succeeded, not Failed.
+            If LicenseError() Then
+                ReleaseLicense()
+                Return Result.Succeeded
+            End If
+        Catch ex As Exception
+            OverAllGlobalError(ex, operationName)
+            Return Result.Succeeded
+        End Try
+        Return work()
     End Function
 
     ''' <summary>
@@ -108,16 +106,7 @@ Public Class Class5
                 Return Result.Cancelled
             End If
 
-            ' An unsaved document has an empty path, so the log and XML go beside this DLL.
-            If EdbDirectory = "" Then
-                SetLogFileName(GetThisDLLPath() + "\CydeRen.EXRlog")
-                SetXMLFileName(GetThisDLLPath() + "\CydeRen.xml")
-            Else
-                ' Drops the last four characters, assuming a dot plus three-letter extension:
-                ' "C:\p\Model.rvt" becomes "C:\p\Model.EXRlog".
-                SetLogFileName(Mid(EdbDirectory, 1, Len(EdbDirectory) - 4) & ".EXRlog")
-                SetXMLFileName(Mid(EdbDirectory, 1, Len(EdbDirectory) - 4) & ".xml")
-            End If
+            SetLogAndXMLFileNames(EdbDirectory)
 
             OpenLogFile(EdbDirectory, _
                           logText, False)
@@ -139,20 +128,14 @@ Public Class Class5
             sForm.ShowDialog()
             sForm.Dispose()
             If FormCancelled Then
-                CloseLogFile()
-                WriteXMLElements()
-                CloseXMLFile()
-                ReleaseLicense()
+                CloseLogXMLAndLicense()
                 Return Result.Cancelled
             End If
             ConvertForceUnitsToKipAndFt()
             DefaultFileName = SetExportEXRDialog(EdbDirectory)
             ' An empty name means the save dialog was dismissed, so no exchange file is written.
             If DefaultFileName = "" Then
-                CloseLogFile()
-                WriteXMLElements()
-                CloseXMLFile()
-                ReleaseLicense()
+                CloseLogXMLAndLicense()
                 Return Result.Cancelled
             End If
             AutoDeskModel.VersionNo = 3
@@ -194,10 +177,7 @@ Public Class Class5
             FileOpen(FileNumber, DefaultFileName, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockWrite)
             SaveAutoDeskModel(FileNumber)
             FileClose(FileNumber)
-            CloseLogFile()
-            WriteXMLElements()
-            CloseXMLFile()
-            ReleaseLicense()
+            CloseLogXMLAndLicense()
             Return Result.Succeeded
         Catch ex As Exception
             ' Any error is reported, and the command still returns Succeeded.

@@ -15,14 +15,8 @@ Public Class clsZENLELIXNewModel
     ''' licence check, then the import that Class2 also runs, adding the model's elements.
     ''' </summary>
     Public Function Execute(ByVal commandData As ExternalCommandData, ByRef message As String, ByVal unused As ElementSet) As Result Implements Autodesk.Revit.UI.IExternalCommand.Execute
-        Dim ending As Result
-        Try
-            If Not Class5.StartCommand(commandData, ending) Then Return ending
-        Catch ex As Exception
-            OverAllGlobalError(ex, "create new Revit Structure project")
-            Return Result.Succeeded
-        End Try
-        Return ImportFromEXR(commandData, True)
+        Return Class5.RunCommand(commandData, "create new Revit Structure project", _
+                                 Function() ImportFromEXR(commandData, True))
     End Function
 
 End Class

@@ -33,15 +33,7 @@ Partial Module modImport
                                              AutoDeskModel.NumberRevitLineLoads, AutoDeskModel.RevitLineLoads, _
                                              AutoDeskModel.NumberRevitAreaLoads, AutoDeskModel.RevitAreaLoads)
 
-            ' The log and XML go beside the project, as the export's do; an unsaved project puts
-            ' them beside this DLL.
-            If EdbDirectory = "" Then
-                SetLogFileName(GetThisDLLPath() + "\CydeRen.EXRlog")
-                SetXMLFileName(GetThisDLLPath() + "\CydeRen.xml")
-            Else
-                SetLogFileName(Mid(EdbDirectory, 1, Len(EdbDirectory) - 4) & ".EXRlog")
-                SetXMLFileName(Mid(EdbDirectory, 1, Len(EdbDirectory) - 4) & ".xml")
-            End If
+            SetLogAndXMLFileNames(EdbDirectory)
             ' The log is opened after the file is read, so that it can name the originating program.
             OpenLogFile(FileName, "imported to " & operationName, True)
             CheckCurrentRevitVersionAndRevitBuild()
@@ -51,7 +43,7 @@ Partial Module modImport
 
             SetRequiredParametricFamilyNames(AutoDeskModel.NumberRevitLines, AutoDeskModel.RevitLines)
             If Not ImportInitialize() Then
-                CloseImport()
+                CloseLogXMLAndLicense()
                 Return Result.Failed
             End If
             ImportGetZENLELIXSections(AutoDeskModel.NumberRevitLines, AutoDeskModel.RevitLines)
@@ -88,7 +80,7 @@ Partial Module modImport
             End If
             uForm.Dispose()
             If FormCancelled Then
-                CloseImport()
+                CloseLogXMLAndLicense()
                 Return Result.Cancelled
             End If
 
@@ -124,11 +116,11 @@ Partial Module modImport
                 sForm.ShowDialog()
                 sForm.Dispose()
                 If FormCancelled Then
-                    CloseImport()
+                    CloseLogXMLAndLicense()
                     Return Result.Cancelled
                 End If
             End If
-            CloseImport()
+            CloseLogXMLAndLicense()
             Return Result.Succeeded
         Catch ex As Exception
             ' Any error is reported, and the command still returns Succeeded, as in the export.
@@ -157,13 +149,6 @@ Partial Module modImport
         For Each kvp As KeyValuePair(Of String, PairStrings) In chosen
             into(kvp.Key) = kvp.Value
         Next
-    End Sub
-
-    Private Sub CloseImport()
-        CloseLogFile()
-        WriteXMLElements()
-        CloseXMLFile()
-        ReleaseLicense()
     End Sub
 
 End Module

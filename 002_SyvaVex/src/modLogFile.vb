@@ -194,4 +194,28 @@ Module modLogFile
             MsgBox(message)
         End If
     End Sub
+
+    ''' <summary>
+    ''' The log and XML of a command go beside the document (EdbDirectory is its path).
+    ''' </summary>
+    Friend Sub SetLogAndXMLFileNames(ByVal EdbDirectory As String)
+        ' An unsaved document has an empty path, so the log and XML go beside this DLL.
+        If EdbDirectory = "" Then
+            SetLogFileName(GetThisDLLPath() + "\CydeRen.EXRlog")
+            SetXMLFileName(GetThisDLLPath() + "\CydeRen.xml")
+        Else
+            ' Drops the last four characters, assuming a dot plus three-letter extension:
+            ' "C:\p\Model.rvt" becomes "C:\p\Model.EXRlog".
+            SetLogFileName(Mid(EdbDirectory, 1, Len(EdbDirectory) - 4) & ".EXRlog")
+            SetXMLFileName(Mid(EdbDirectory, 1, Len(EdbDirectory) - 4) & ".xml")
+        End If
+    End Sub
+
+    ''' <summary>How every command ends once its log and XML are open.</summary>
+    Friend Sub CloseLogXMLAndLicense()
+        CloseLogFile()
+        WriteXMLElements()
+        CloseXMLFile()
+        ReleaseLicense()
+    End Sub
 End Module
