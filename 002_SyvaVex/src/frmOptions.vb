@@ -28,26 +28,15 @@ Partial Friend Class frmOptions
         FindNumberOfEntities(If(chkSelection.Checked, mSelectedElements, mAllElements), NoLevels, NoGrids, NoWalls, _
                              NoFloors, NoOpenings, NoLines, NoColumns, NoBeams, NoBraces, NoFootings, NoLoadCases, _
                              NoLoadCombos, NoPointLoads, NoLineLoads, NoAreaLoads, NoMaterials)
-        SetLegend(chkGrids, NoGrids, "Grid Line")
-        SetLegend(ChkFrames, NoColumns + NoBeams + NoBraces, "Frame")
-        SetLegend(ChkWalls, NoWalls, "Wall")
-        SetLegend(ChkFloorSlabs, NoFloors, "Floor Slab")
-        SetLegend(chkFootings, NoFootings, "Footing")
-        SetLegend(ChkPointLoads, NoPointLoads, "Point Load")
-        SetLegend(chkLineLoads, NoLineLoads, "Line Load")
-        SetLegend(chkAreaLoads, NoAreaLoads, "Area Load")
-        SetLegend(chkLoadCombos, NoLoadCombos, "Load Combo")
-    End Sub
-
-    Private Sub SetLegend(ByVal abox As CheckBox, ByVal noOfElements As Integer, ByVal legend As String)
-        abox.Text = legend
-        If noOfElements = 0 Then
-            abox.Text &= "s"
-        ElseIf noOfElements = 1 Then
-            abox.Text &= " (1)"
-        Else
-            abox.Text &= "s (" & noOfElements.ToString & ")"
-        End If
+        frmUpdate.SetLegend(chkGrids, NoGrids, "Grid Line")
+        frmUpdate.SetLegend(ChkFrames, NoColumns + NoBeams + NoBraces, "Frame")
+        frmUpdate.SetLegend(ChkWalls, NoWalls, "Wall")
+        frmUpdate.SetLegend(ChkFloorSlabs, NoFloors, "Floor Slab")
+        frmUpdate.SetLegend(chkFootings, NoFootings, "Footing")
+        frmUpdate.SetLegend(ChkPointLoads, NoPointLoads, "Point Load")
+        frmUpdate.SetLegend(chkLineLoads, NoLineLoads, "Line Load")
+        frmUpdate.SetLegend(chkAreaLoads, NoAreaLoads, "Area Load")
+        frmUpdate.SetLegend(chkLoadCombos, NoLoadCombos, "Load Combo")
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click

@@ -164,6 +164,10 @@ Partial Friend Class frmUpdate
         Else
             abox.Checked = True
         End If
+        SetLegend(abox, noOfElements, legend)
+    End Sub
+    ''' <summary>The box's legend with its count; frmOptions shows its counts the same way.</summary>
+    Friend Shared Sub SetLegend(ByVal abox As CheckBox, ByVal noOfElements As Integer, ByVal legend As String)
         abox.Text = legend
         If noOfElements = 0 Then
             abox.Text &= "s"
