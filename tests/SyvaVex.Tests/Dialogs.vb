@@ -10,8 +10,7 @@ Module Dialogs
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
                                        If f.GetType().Name = "MessageBoxForm" Then
-                                           ' Mono's message box keeps its text in this field.
-                                           texts.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                                           texts.Add(MessageText(f))
                                            f.Close()
                                        ElseIf f.Modal Then
                                            texts.Add("[" & f.GetType().Name & "]")
@@ -27,5 +26,10 @@ Module Dialogs
             timer.Dispose()
         End Try
         Return texts
+    End Function
+
+    ''' <summary>Mono's message box keeps its text in this field.</summary>
+    Function MessageText(ByVal f As Form) As String
+        Return CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
     End Function
 End Module

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports Autodesk.Revit.UI
 Imports SyvaVex
 
@@ -7,29 +6,6 @@ Imports SyvaVex
 ''' stand-in project with the dialogs answered; the .EXR is read back with the project's reader.
 ''' </summary>
 Public Class ExportTests
-    ''' <summary>
-    ''' Reads the .EXR back with OpenAutoDeskModel. Visual Basic's file numbers belong to the
-    ''' assembly that opened them, so the test hands its open file to SyvaVex's table.
-    ''' </summary>
-    Private Shared Function ReadBack(ByVal exr As String) As Boolean
-        Dim fn = FreeFile()
-        FileOpen(fn, exr, OpenMode.Binary, OpenAccess.Read)
-        Dim pd = GetType(FileSystem).Assembly.GetType("Microsoft.VisualBasic.CompilerServices.ProjectData")
-        Dim project = pd.GetMethod("GetProjectData", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
-        Dim files = Function(a As Assembly)
-                        Dim d = pd.GetMethod("GetAssemblyData", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(project, {a})
-                        Return CType(d.GetType().GetField("m_Files").GetValue(d), ArrayList)
-                    End Function
-        Dim theirs = files(GetType(Class5).Assembly)
-        theirs(fn) = files(GetType(ExportTests).Assembly)(fn)
-        Try
-            Return OpenAutoDeskModel(fn)
-        Finally
-            theirs(fn) = Nothing
-            FileClose(fn)
-        End Try
-    End Function
-
     ' The name typed into the save dialog, not the one it offers.
     Private Shared ReadOnly Property Exr As String
         Get
@@ -46,7 +22,7 @@ Public Class ExportTests
         Dim app = ExportModel.NewProject()
         Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, True, False, Exr))
         Assert.True(File.Exists(Beside(".EXRlog")) AndAlso File.Exists(Beside(".xml")))
-        Assert.True(ReadBack(Exr))
+        Assert.True(modImport.ReadEXRFile(Exr))
         With AutoDeskModel
             Assert.Equal({3, -1, -1, -1, 0}, {.VersionNo, .ModelAvailable, .IsRevitModelAvailable, .IsUpdatingETABSModel, .SelectedObjectOnly})
             Assert.Equal("2015.0", .Version)
@@ -89,7 +65,7 @@ Public Class ExportTests
     Public Sub ASelectionCarriesLevelsAndLoadCasesOnlyForANewModel(ByVal updating As Boolean, ByVal levels As Integer, ByVal cases As Integer, ByVal updateFlag As Integer)
         Dim app = ExportModel.NewProject()
         Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, updating, True, Exr))
-        Assert.True(ReadBack(Exr))
+        Assert.True(modImport.ReadEXRFile(Exr))
         With AutoDeskModel
             Assert.Equal({updateFlag, -1}, {.IsUpdatingETABSModel, .SelectedObjectOnly})
             Assert.Equal({levels, 2, 0, 0, cases, 0, 1, 1, 0}, {.NumberRevitLevels, .NumberRevitLines, .NumberRevitWalls, .NumberRevitFloors, .NumberRevitLoadCases, .NumberRevitLoadCombos,

@@ -214,8 +214,7 @@ Module ImportModel
                                    If shown.Count = 0 Then Return
                                    Dim top As Form = shown.Last()
                                    If top.GetType().Name = "MessageBoxForm" Then
-                                       ' Mono's message box keeps its text in this field.
-                                       texts.Add(CStr(top.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(top)))
+                                       texts.Add(MessageText(top))
                                        top.Close()
                                    ElseIf top.Text = "Open EXR File" Then
                                        If exrName Is Nothing Then
