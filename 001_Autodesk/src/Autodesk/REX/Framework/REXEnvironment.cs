@@ -384,8 +384,8 @@ namespace Autodesk.REX.Framework
             {
                 return;
             }
-            // Close only releases this process's handle to each matching process and does not end
-            // it. Failures are logged, not thrown.
+            // Each matching process is ended and this process's handle to it is released.
+            // Failures are logged, not thrown.
             Process[] existingproc = Process.GetProcessesByName("REX.Service");
             try
             {
@@ -393,6 +393,7 @@ namespace Autodesk.REX.Framework
                 {
                     foreach (Process ev in existingproc)
                     {
+                        ev.Kill();
                         ev.Close();
                     }
                 }
