@@ -155,8 +155,15 @@ namespace Autodesk.Tests
                 started = Process.GetProcessesByName("REX.Service").Where(p => !before.Contains(p.Id)).ToList();
             }
             current.Env.StopService();
-            started.ForEach(p => p.Kill());
+            bool stopped = false;
+            for (int i = 0; i < 100 && !stopped; i++)
+            {
+                System.Threading.Thread.Sleep(100);
+                stopped = !Process.GetProcessesByName("REX.Service").Any(p => started.Any(s => s.Id == p.Id));
+            }
+            started.Where(p => !p.HasExited).ToList().ForEach(p => p.Kill());
             Assert.Single(started);
+            Assert.True(stopped);
         }
 
         [Fact]
