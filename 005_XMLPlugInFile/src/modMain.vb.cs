@@ -59,63 +59,61 @@ namespace XMLPlugInFile {
         private static bool WriteXMLFile(string intialpath, ref string errormsg) {
             try {
                 {
-                    string str1;
-                    str1 = intialpath;
                     string XMLFIleName;
                     XMLFIleName = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData);
-                    // DirectoryExists creates the add-in folder if needed, so the file write below
-                    // has a place to go.
-                    if (DirectoryExists(XMLFIleName)) {
+                    // EnsureAddinsDirectory creates the add-in folder if needed, so the file write
+                    // below has a place to go.
+                    if (EnsureAddinsDirectory(XMLFIleName)) {
                         XMLFIleName = XMLFIleName + @"\Autodesk\Revit\Addins\2015\CydeRen.addin";
                         // The false argument replaces any earlier manifest, and UnicodeEncoding
                         // writes UTF-16, while the declaration on the next line names utf-8.
-                        var mysr = new StreamWriter(Strings.Trim(XMLFIleName), false, new UnicodeEncoding());
+                        var writer = new StreamWriter(Strings.Trim(XMLFIleName), false, new UnicodeEncoding());
                         Console.WriteLine(" >>   " + XMLFIleName);
-                        mysr.WriteLine("<?xml version=\"1.0\" encoding=\"utf-8\" standalone=\"no\"?>");
-                        mysr.WriteLine("<RevitAddIns>");
-                        mysr.WriteLine("  <AddIn Type=\"Command\">");
+                        writer.WriteLine("<?xml version=\"1.0\" encoding=\"utf-8\" standalone=\"no\"?>");
+                        writer.WriteLine("<RevitAddIns>");
+                        writer.WriteLine("  <AddIn Type=\"Command\">");
                         // Every entry points at the same library, built from the given folder or
                         // the program's own folder.
-                        mysr.WriteLine("  <Assembly>" + str1 + @"\SyvaVex.dll</Assembly>");
-                        mysr.WriteLine("  <AddInId>CB874490-D764-4B85-8A5F-D5C5B9D1107A</AddInId>");
-                        mysr.WriteLine("  <FullClassName>SyvaVex.Class1</FullClassName>");
-                        mysr.WriteLine("  <Text>Export to Create New ETABS SAFE or SAP2000 Model...</Text>");
-                        mysr.WriteLine("  <VisibilityMode>AlwaysVisible</VisibilityMode>");
-                        mysr.WriteLine("  <LanguageType>Unknown</LanguageType>");
-                        mysr.WriteLine("  <VendorId>CSIX</VendorId>");
-                        mysr.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
-                        mysr.WriteLine("</AddIn>");
-                        mysr.WriteLine("<AddIn Type=\"Command\">");
-                        mysr.WriteLine("  <Assembly>" + str1 + @"\SyvaVex.dll</Assembly>");
-                        mysr.WriteLine("  <AddInId>C3BC807D-0BEA-4971-B69B-B49796120995</AddInId>");
-                        mysr.WriteLine("  <FullClassName>SyvaVex.Class5</FullClassName>");
-                        mysr.WriteLine("  <Text>Export to Update Existing ETABS or SAFE Model...</Text>");
-                        mysr.WriteLine("  <LanguageType>Unknown</LanguageType>");
-                        mysr.WriteLine("  <VendorId>CSIX</VendorId>");
-                        mysr.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
-                        mysr.WriteLine("</AddIn>");
-                        mysr.WriteLine("  <AddIn Type=\"Command\">");
-                        mysr.WriteLine("  <Assembly>" + str1 + @"\SyvaVex.dll</Assembly>");
-                        mysr.WriteLine("  <AddInId>89F7AB6D-05AB-4b3e-97BD-6BB96030E96D</AddInId>");
-                        mysr.WriteLine("  <FullClassName>SyvaVex.clsZENLELIXNewModel</FullClassName>");
-                        mysr.WriteLine("  <Text>Import to Create New Revit Structure Project from ETABS SAFE or SAP2000...</Text>");
-                        mysr.WriteLine("  <LanguageType>Unknown</LanguageType>");
-                        mysr.WriteLine("  <VendorId>CSIX</VendorId>");
-                        mysr.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
-                        mysr.WriteLine("</AddIn>");
-                        mysr.WriteLine("<AddIn Type=\"Command\">");
-                        mysr.WriteLine("  <Assembly>" + str1 + @"\SyvaVex.dll</Assembly>");
-                        mysr.WriteLine("  <AddInId>ECC8D01F-5175-4b9e-85BB-F7290E639050</AddInId>");
-                        mysr.WriteLine("  <FullClassName>SyvaVex.Class2</FullClassName>");
-                        mysr.WriteLine("  <Text>Import to Update Existing Revit Structure Project from ETABS or SAFE...</Text>");
-                        mysr.WriteLine("  <LanguageType>Unknown</LanguageType>");
-                        mysr.WriteLine("  <VendorId>CSIX</VendorId>");
-                        mysr.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
-                        mysr.WriteLine("</AddIn>");
-                        mysr.WriteLine("</RevitAddIns>");
+                        writer.WriteLine("  <Assembly>" + intialpath + @"\SyvaVex.dll</Assembly>");
+                        writer.WriteLine("  <AddInId>CB874490-D764-4B85-8A5F-D5C5B9D1107A</AddInId>");
+                        writer.WriteLine("  <FullClassName>SyvaVex.Class1</FullClassName>");
+                        writer.WriteLine("  <Text>Export to Create New ETABS SAFE or SAP2000 Model...</Text>");
+                        writer.WriteLine("  <VisibilityMode>AlwaysVisible</VisibilityMode>");
+                        writer.WriteLine("  <LanguageType>Unknown</LanguageType>");
+                        writer.WriteLine("  <VendorId>CSIX</VendorId>");
+                        writer.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
+                        writer.WriteLine("</AddIn>");
+                        writer.WriteLine("<AddIn Type=\"Command\">");
+                        writer.WriteLine("  <Assembly>" + intialpath + @"\SyvaVex.dll</Assembly>");
+                        writer.WriteLine("  <AddInId>C3BC807D-0BEA-4971-B69B-B49796120995</AddInId>");
+                        writer.WriteLine("  <FullClassName>SyvaVex.Class5</FullClassName>");
+                        writer.WriteLine("  <Text>Export to Update Existing ETABS or SAFE Model...</Text>");
+                        writer.WriteLine("  <LanguageType>Unknown</LanguageType>");
+                        writer.WriteLine("  <VendorId>CSIX</VendorId>");
+                        writer.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
+                        writer.WriteLine("</AddIn>");
+                        writer.WriteLine("  <AddIn Type=\"Command\">");
+                        writer.WriteLine("  <Assembly>" + intialpath + @"\SyvaVex.dll</Assembly>");
+                        writer.WriteLine("  <AddInId>89F7AB6D-05AB-4b3e-97BD-6BB96030E96D</AddInId>");
+                        writer.WriteLine("  <FullClassName>SyvaVex.clsZENLELIXNewModel</FullClassName>");
+                        writer.WriteLine("  <Text>Import to Create New Revit Structure Project from ETABS SAFE or SAP2000...</Text>");
+                        writer.WriteLine("  <LanguageType>Unknown</LanguageType>");
+                        writer.WriteLine("  <VendorId>CSIX</VendorId>");
+                        writer.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
+                        writer.WriteLine("</AddIn>");
+                        writer.WriteLine("<AddIn Type=\"Command\">");
+                        writer.WriteLine("  <Assembly>" + intialpath + @"\SyvaVex.dll</Assembly>");
+                        writer.WriteLine("  <AddInId>ECC8D01F-5175-4b9e-85BB-F7290E639050</AddInId>");
+                        writer.WriteLine("  <FullClassName>SyvaVex.Class2</FullClassName>");
+                        writer.WriteLine("  <Text>Import to Update Existing Revit Structure Project from ETABS or SAFE...</Text>");
+                        writer.WriteLine("  <LanguageType>Unknown</LanguageType>");
+                        writer.WriteLine("  <VendorId>CSIX</VendorId>");
+                        writer.WriteLine("  <VendorDescription>Sample Engineering Ltd, www.vendor.example</VendorDescription>");
+                        writer.WriteLine("</AddIn>");
+                        writer.WriteLine("</RevitAddIns>");
                         // The writer is closed only on this path, so an exception during writing
                         // leaves it open until it is collected.
-                        mysr.Close();
+                        writer.Close();
                         return true;
                     }
                     else {
@@ -126,21 +124,21 @@ namespace XMLPlugInFile {
             }
             catch (Exception ex) {
                 ProjectData.SetProjectError(ex);
-                var e = ex;
-                errormsg = e.Message;
+                errormsg = ex.Message;
                 ProjectData.ClearProjectError();
                 return false;
             }
         }
         /// <summary>
-        /// The name is misleading: this also creates the folder. It is true when the folder exists
-        /// after the call, and CreateDirectory builds any missing parent folders.
+        /// Creates the add-in folder under the common data folder when it is missing. It is true
+        /// when the folder exists after the call, and CreateDirectory builds any missing parent
+        /// folders.
         /// </summary>
-        private static bool DirectoryExists(string XMLFIleName) {
-            if (System.IO.Directory.Exists(XMLFIleName + @"\Autodesk\Revit\Addins\2015"))
+        private static bool EnsureAddinsDirectory(string commonDataFolder) {
+            if (System.IO.Directory.Exists(commonDataFolder + @"\Autodesk\Revit\Addins\2015"))
                 return true;
             else {
-                System.IO.DirectoryInfo di = System.IO.Directory.CreateDirectory(XMLFIleName + @"\Autodesk\Revit\Addins\2015");
+                System.IO.DirectoryInfo di = System.IO.Directory.CreateDirectory(commonDataFolder + @"\Autodesk\Revit\Addins\2015");
                 if (di.Exists)
                     return true;
                 else
