@@ -175,8 +175,11 @@ Public Class Class5
             FileNumber = FreeFile()
             ' LockWrite keeps other processes from writing the file while the model is saved.
             FileOpen(FileNumber, DefaultFileName, OpenMode.Binary, OpenAccess.ReadWrite, OpenShare.LockWrite)
-            SaveAutoDeskModel(FileNumber)
-            FileClose(FileNumber)
+            Try
+                SaveAutoDeskModel(FileNumber)
+            Finally
+                FileClose(FileNumber)
+            End Try
             CloseLogXMLAndLicense()
             Return Result.Succeeded
         Catch ex As Exception
