@@ -340,7 +340,7 @@ Public Module CydeRenGeom
 	Public Function SameDBXYZs(pt1 As DB.XYZ, pt2 As DB.XYZ, tol As Double) As Boolean
 		Return Math.Abs(pt1.X - pt2.X) <= tol AndAlso
 					Math.Abs(pt1.Y - pt2.Y) <= tol AndAlso
-					Math.Abs(pt1.Z - pt2.Z) < tol
+					Math.Abs(pt1.Z - pt2.Z) <= tol
 	End Function
 	''' <summary>
 	''' Signed area: positive when the corners run counterclockwise seen from the tip of normal,
