@@ -99,10 +99,14 @@ Public Module CydeRenStrings
         InchesDecimal = InValueInFt - Feets
         Inches = InchesDecimal * 12
         Inches = Math.Round(Inches, 2)
+        If Math.Abs(Inches) >= 12 Then
+            Feets = Feets + Math.Sign(Inches)
+            Inches = Inches - 12 * Math.Sign(Inches)
+        End If
 
         InchText = ""
-        If Feets > 0 Then InchText = CStr(Feets) & "' - "
-        InchText = InchText & CStr(Inches) & """"
+        If Feets <> 0 Then InchText = CStr(Feets) & "' - "
+        InchText = InchText & CStr(If(Feets <> 0, Math.Abs(Inches), Inches)) & """"
 
         If Inches = 0 And Feets = 0 Then InchText = "0"
         Return InchText
