@@ -158,7 +158,7 @@ Partial Friend Class frmFrameMapping
 
     Private Sub ComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim cbo = DirectCast(sender, DataGridViewComboBoxEditingControl)
-        If cbo Is Nothing Then Exit Sub
+        If cbo Is Nothing OrElse cbo.SelectedItem Is Nothing Then Exit Sub
         Dim newVal = cbo.SelectedItem.ToString
         ' The pick is written straight to the cell, which raises CellValueChanged at once rather
         ' than when the cell loses focus. m_currentCol comes from the last CellClick.
