@@ -317,6 +317,9 @@ Partial Friend Class frmUpdate
 #End Region
 
     Private Sub ChkFrames_CheckedChanged(sender As Object, e As EventArgs) Handles ChkFrames.CheckedChanged, ChkWalls.CheckedChanged, ChkFloorSlabs.CheckedChanged
+        ImportFrames = ChkFrames.Checked
+        ImportWalls = ChkWalls.Checked
+        ImportFloors = ChkFloorSlabs.Checked
         EnablechkMeshedReplacementAsAppropriate()
     End Sub
 End Class
