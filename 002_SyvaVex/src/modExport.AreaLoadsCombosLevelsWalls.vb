@@ -457,9 +457,6 @@ Partial Module modExport
                     If CydeRenGeom.SamePoints(XPrev, yPrev, zPrev, endPoint.X, endPoint.Y, endPoint.Z) Then
                         Areaptnumber = 0
                     End If
-                    XPrev = endPoint.X
-                    yPrev = endPoint.Y
-                    zPrev = endPoint.Z
 
                 Next IndiceCurve
 
