@@ -88,7 +88,7 @@ Partial Module modExport
                         End If
 
                     Catch ex As Exception
-
+                        AddWarning(ex.Message, Wallx.Id.IntegerValue, "export wall structural material")
                     End Try
                 End If
 
@@ -258,7 +258,7 @@ Partial Module modExport
                                 End If
 
                             Catch ex As Exception
-
+                                AddWarning(ex.Message, Floor.Id.IntegerValue, "export floor structural material")
                             End Try
                         End If
 
@@ -425,7 +425,8 @@ Partial Module modExport
                 ' and expect the start point of new element
 
                 Dim lst As New List(Of XYZ)
-                ' An arc contributes only its two endpoints, in the curve's own parameter order.
+                ' An arc contributes only its two endpoints; the check below puts them in walking
+                ' order.
                 ' The arc shape is carried by the number from ImportOneArc.
                 lst.Add(currentCurve.GetEndPoint(0))
                 lst.Add(currentCurve.GetEndPoint(1))
@@ -433,6 +434,7 @@ Partial Module modExport
             Else ' line curve
                 tessPoints = New List(Of XYZ)(currentCurve.Tessellate())
             End If
+            If Not CydeRenGeom.SameDBXYZs(tessPoints(0), startPoint, 0.01) Then tessPoints.Reverse()
 
             ' Every curve appends all of its points, so shared corners appear twice. For example,
             ' a rectangle of four lines gives eight points in its area, and NumberPoints counts
