@@ -322,6 +322,7 @@ Partial Module modExport
         End If
 
         Dim analyticalModel = familyInstance.GetAnalyticalModel()
+        Dim ModelFirstLineNumber As Integer = NumberRevitProjectLines + 1
 
         ' Example: a curve tessellated into 4 points gives 3 lines. A curve with fewer than 2
         ' points adds none.
@@ -413,8 +414,9 @@ Partial Module modExport
         Next
 
         Dim materialNumber = ImportOneMaterialFromFamilyInstance(familyInstance)
-        ' If no line was made, both bounds stay 0 and only slot 0 receives the material.
-        For i = FirstLineNumber To LastLineNumber
+        ' Every line made for this instance, across all curves, receives the material. If no line
+        ' was made, no slot receives it.
+        For i = ModelFirstLineNumber To LastLineNumber
             RevitProjectLines(i).Section.MatNo = materialNumber
         Next
         ' Item 4 of the activity list must exist. It is refreshed on the first, every fifth and
