@@ -30,8 +30,8 @@ Partial Module modExport
         End If
 
         XMLMainElementAdd("AreaLoad", "13", 0, Nothing, Nothing)
-        ' The count rises before the record is filled, so a record whose export throws still keeps
-        ' its slot and its XML element.
+        ' The count rises before the record is filled. A record whose export throws gives its slot
+        ' back but keeps its XML element.
         NumberRevitProjectAreaLoads += 1
         Try
             With RevitProjectAreaLoads(NumberRevitProjectAreaLoads)
@@ -174,8 +174,10 @@ Partial Module modExport
             End With
 
         Catch ex As Exception
-            ' On failure the counter is not reduced and the progress line is not updated.
+            ' On failure the slot is cleared and given back, and the progress line is not updated.
             AddWarning(ex.Message, areaLoadItem.Id.IntegerValue, "export area load")
+            RevitProjectAreaLoads(NumberRevitProjectAreaLoads) = Nothing
+            NumberRevitProjectAreaLoads -= 1
             ImportOneAreaLoad = False
             Exit Function
         End Try
@@ -262,6 +264,7 @@ Partial Module modExport
             End With
         Catch ex As Exception
             AddWarning(ex.Message, loadCombo.Id.IntegerValue, "export load combo")
+            NumberRevitProjectLoadCombos -= 1
             ImportOneLoadCombo = False
             Exit Function
         End Try
@@ -293,6 +296,7 @@ Partial Module modExport
             End With
         Catch ex As Exception
             AddWarning(ex.Message, levelItem.Id.IntegerValue, "export level")
+            NumberRevitProjectLevels -= 1
             ImportOneLevel = False
             Exit Function
         End Try
@@ -480,6 +484,8 @@ Partial Module modExport
             End With
         Catch ex As Exception
             AddWarning(ex.Message, Wallx.Id.IntegerValue, "export wall")
+            RevitProjectWalls(NumberRevitProjectWalls) = Nothing
+            NumberRevitProjectWalls -= 1
             ImportOneWall = False
             Exit Function
         End Try

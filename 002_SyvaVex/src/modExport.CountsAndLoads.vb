@@ -317,9 +317,8 @@ Partial Module modExport
 
         If LoadCase Is Nothing Then Return False
 
-        ' The XML element is added and the counter advanced before the copy. So a case that fails
-        ' inside Try still uses up a slot, and the arrays must be sized for every attempt, not
-        ' only for successes.
+        ' The XML element is added and the counter advanced before the copy, so the arrays must
+        ' be sized for every attempt. A case that fails inside Try gives its slot back.
         XMLMainElementAdd("LoadCase", "9", 0, Nothing, Nothing)
         NumberRevitProjectLoadCases = NumberRevitProjectLoadCases + 1
 
@@ -342,6 +341,7 @@ Partial Module modExport
 
         Catch ex As Exception
             AddWarning(ex.Message, LoadCase.Id.IntegerValue, "update load case")
+            NumberRevitProjectLoadCases -= 1
             Return False
         End Try
 
@@ -388,6 +388,7 @@ Partial Module modExport
             End With
         Catch ex As Exception
             AddWarning(ex.Message, pointLoad.Id.IntegerValue, "export point load")
+            NumberRevitProjectPointLoads -= 1
             Return False
         End Try
 
@@ -447,6 +448,7 @@ Partial Module modExport
             End With
         Catch ex As Exception
             AddWarning(ex.Message, lineLoad.Id.IntegerValue, "export line load")
+            NumberRevitProjectLineLoads -= 1
             Return False
         End Try
 

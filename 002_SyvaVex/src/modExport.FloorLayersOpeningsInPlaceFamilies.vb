@@ -247,6 +247,8 @@ Partial Module modExport
 
         Catch ex As Exception
             AddWarning(ex.Message, Open.Id.IntegerValue, "export floor opening")
+            RevitProjectFloors(NumberRevitProjectFloors) = Nothing
+            NumberRevitProjectFloors -= 1
             Return False
         End Try
         ' Refreshing only on the first, every fifth and the last floor keeps UI updates rare.

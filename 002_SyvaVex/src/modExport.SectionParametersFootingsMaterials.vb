@@ -377,6 +377,8 @@ Partial Module modExport
         Catch ex As Exception
             ' The warning carries the element id so the failed footing can be found in the model.
             AddWarning(ex.Message, familyInstance.Id.IntegerValue, " export footing")
+            NumberRevitProjectFootings -= 1
+            ReDim Preserve RevitProjectFootings(0 To NumberRevitProjectFootings)
             Return False
         End Try
 

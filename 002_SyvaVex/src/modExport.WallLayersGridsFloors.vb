@@ -104,8 +104,8 @@ Partial Module modExport
         End If
 
         XMLMainElementAdd("Grid", "3", 0, Nothing, Nothing)
-        ' The counter advances before the record is filled, so a grid that fails in the Try block
-        ' still uses up its index.
+        ' The counter advances before the record is filled, and a grid that fails in the Try block
+        ' gives its index back.
         NumberRevitProjectGrids += 1
 
         Try
@@ -135,6 +135,7 @@ Partial Module modExport
             End With
         Catch ex As Exception
             AddWarning(ex.Message, gridx.Id.IntegerValue, "export grid line")
+            NumberRevitProjectGrids -= 1
             ImportOneGrid = False
             Exit Function
         End Try
@@ -162,7 +163,7 @@ Partial Module modExport
 
         Dim analytModel As [Structure].AnalyticalModel = Floor.GetAnalyticalModel
 
-        ' As with grids, a floor that fails later still uses up this index.
+        ' As with grids, a floor that fails later gives this index back.
         NumberRevitProjectFloors += 1
 
         Dim idaddparamnr As Integer = 0
@@ -276,6 +277,8 @@ Partial Module modExport
 
         Catch ex As Exception
             AddWarning(ex.Message, Floor.Id.IntegerValue, "export floor")
+            RevitProjectFloors(NumberRevitProjectFloors) = Nothing
+            NumberRevitProjectFloors -= 1
             ImportOneFloor = False
             Exit Function
         End Try
