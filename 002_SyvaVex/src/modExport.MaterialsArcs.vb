@@ -434,10 +434,9 @@ Partial Module modExport
                                     End If
                                 End If
                             End If
-                            ' Once radius, center and both ends match, the search ends here.
-                            ' If the normal differs, a new entry is appended without checking
-                            ' later entries.
-                            Exit For
+                            ' Once radius, center and both ends match, only the normal remains.
+                            ' If the normal differs, the search goes on with later entries.
+                            Continue For
 
                         End If
                     End If
