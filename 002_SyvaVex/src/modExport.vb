@@ -238,9 +238,8 @@ Partial Module modExport
                         ImportOnePointLoad(orel)
                     End If
                 End If
+                If processedCnt Mod 25 = 0 Then System.Windows.Forms.Application.DoEvents()
             Next elid
-
-            If processedCnt Mod 25 = 0 Then System.Windows.Forms.Application.DoEvents()
 
             sForm.lstActivity.Items.Add("Done...Press 'OK' to continue.")
         Catch ex As System.Exception
