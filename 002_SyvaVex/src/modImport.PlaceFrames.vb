@@ -423,6 +423,7 @@ Partial Module modImport
                 RotatedToGlobalX = True
                 Dim locCurve As LocationCurve = TryCast(newFamilyInstance.Location, LocationCurve)
                 Dim original_curve As Curve = CreateRevitSlantedColumnCurve(AutoDeskModel.RevitLines(firstLineno), AutoDeskModel.RevitLines(lastLineNo))
+                If locCurve IsNot Nothing Then locCurve.Curve = original_curve
             End If
 
             'now set the base and top level parameters
