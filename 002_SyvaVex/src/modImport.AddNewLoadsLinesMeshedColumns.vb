@@ -136,8 +136,8 @@ Partial Module modImport
             loadCaseArray.Clear()
             Dim factors As Double()
             If ZENLELIXLoadCombo.NumberLoadCases > 0 Then
-                ' factors has one slot for each listed case. With no cases it still gets a single
-                ' element at index 0.
+                ' factors has one slot for each listed case, and is trimmed below to the cases
+                ' found. With no cases it still gets a single element at index 0 before the trim.
                 ReDim factors(ZENLELIXLoadCombo.NumberLoadCases - 1)
             Else
                 ReDim factors(0)
@@ -146,7 +146,7 @@ Partial Module modImport
             Dim n As Integer = -1
             ' n counts only the cases that were found, so each factor stays beside its case in
             ' loadCaseArray. For example, with three cases and the second missing, loadCaseArray
-            ' holds cases 1 and 3 and factors is {F1, F3, 0}.
+            ' holds cases 1 and 3 and factors is {F1, F3}.
             For i As Integer = 1 To ZENLELIXLoadCombo.NumberLoadCases
                 Dim newCase As LoadCase = FindLoadCaseFromName(ZENLELIXLoadCombo.LoadCases(i))
                 If newCase IsNot Nothing Then
@@ -155,6 +155,7 @@ Partial Module modImport
                     factors(n) = ZENLELIXLoadCombo.Factors(i)
                 End If
             Next
+            ReDim Preserve factors(n)
 
             ' Str puts a leading space before a non-negative number, so combo 3 gets the usage
             ' name "ZENLELIX- 3". Every call creates a new usage named from ComboNumber.

@@ -78,7 +78,7 @@ Partial Module modImport
         End If
         'Call the function that searches all family instances in the current project and returns the desired Family Symbol
         'if no instances exist of it return Nothing
-        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, StructuralType.Column)
+        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, 1)
         If NewFamilySymbol IsNot Nothing Then
             col.Symbol = NewFamilySymbol 'Change the column section type
             If logIt Then modLogFile.LogChange("Changed Column section", col.Id, "from " + OldTypeName + " to " + ZENLELIXSectionName)
@@ -368,9 +368,9 @@ Partial Module modImport
             Dim j As Integer = 0
             newCases.Clear()
 
-            ' The factor array is sized for every listed case (at least one slot). If 3 cases are
-            ' listed and the second is not found, the cases are [c1, c3] and the factors are [f1,
-            ' f3, 0].
+            ' The factor array is sized for every listed case (at least one slot) and then trimmed to
+            ' the cases found. If 3 cases are listed and the second is not found, the cases are
+            ' [c1, c3] and the factors are [f1, f3].
             If OneLoadCombo.NumberLoadCases > 0 Then
                 ReDim newFactors(0 To OneLoadCombo.NumberLoadCases - 1)
             Else
@@ -390,6 +390,7 @@ Partial Module modImport
 
                 End If
             Next
+            ReDim Preserve newFactors(j)
 
             ' Str puts a leading space before a non-negative number, so combo 3 gives the usage
             ' name "ZENLELIX- 3". A new usage is created on every call.
