@@ -38,8 +38,8 @@ Partial Module modImport
             Dim momentsZsame As [Boolean] = [Math].Abs(aLineLoad.Moment1.Z - aLineLoad.Moment2.Z) < smallNumber
             Dim sameAtAllPoints = forcesXsame And forcesYsame And forcesZsame And _
                                   momentsXsame And momentsYsame And momentsZsame
-            ' True only when both ends already carry equal values. It decides at 159 whether the
-            ' flag cleared at 132 is set again.
+            ' True only when both ends already carry equal values. It is replaced below by the same
+            ' test on the imported values before the uniform flag is set again.
             changesDesign = sameAtAllPoints
 
             ' A direction counts as erased when the load has no component in it, or the model
@@ -147,8 +147,8 @@ Partial Module modImport
                 Dim changedForceEndX, changedForceEndY, changedForceEndZ As Boolean
                 Dim changedMomentEndX, changedMomentEndY, changedMomentEndZ As Boolean
                 Dim changedLoadCase As Boolean
-                ' Cleared before the twelve end values are written. It is set again at 159 only
-                ' when both ends were equal before import.
+                ' Cleared before the twelve end values are written. It is set again below only
+                ' when the imported values are equal at both ends.
                 RevitDBUtils.SetIntegerParameter(aLineLoad, CType(-1015003, BuiltInParameter),
                                                  0, changedUniform)
                 ' Each begin value takes the summed begin value, or the end value when switchEnds
@@ -178,6 +178,11 @@ Partial Module modImport
                                                 If(switchEnds, Myi, Myj), 0.01, changedMomentEndY)
                 RevitDBUtils.SetDoubleParameter(aLineLoad, BuiltInParameter.LOAD_LINEAR_MOMENT_MZ2,
                                                 If(switchEnds, Mzi, Mzj), 0.01, changedMomentEndZ)
+                ' Uniform only when the imported values are equal at both ends.
+                Dim sameTol As Double = 6.852177964766101E-07
+                changesDesign = [Math].Abs(Fxi - Fxj) < sameTol And [Math].Abs(Fyi - Fyj) < sameTol And _
+                                [Math].Abs(Fzi - Fzj) < sameTol And [Math].Abs(Mxi - Mxj) < sameTol And _
+                                [Math].Abs(Myi - Myj) < sameTol And [Math].Abs(Mzi - Mzj) < sameTol
                 If changesDesign Then _
                     RevitDBUtils.SetIntegerParameter(aLineLoad, CType(-1015003, BuiltInParameter),
                                                      changesDesign, changedUniform)
@@ -413,8 +418,8 @@ Partial Module modImport
                 zenlelixSectDesignName = zenlelixSectTypename
                 updatedName = True
             End If
-            ' A number of 0 or out of range gives InvalidElementId, which counts as matching at
-            ' 369.
+            ' A number of 0 or out of range gives InvalidElementId, which counts as matching in
+            ' the thickness check below.
             Dim thickMatNo As Integer = Math.Max(ZENLELIXWall.MatNo, ZENLELIXWall.Section.MatNo)
             Dim matName = ""
             Dim materialId As ElementId = GetRevitMaterialIdFromMatNo(thickMatNo, matName)
@@ -461,10 +466,10 @@ Partial Module modImport
             wall.WallType = newWallType
             If logIt Then LogChange("Changed Wall type", wall.Id, "to " & newWallType.Name)
 
-            ' Caches the new type so later walls with the same pointer can reuse it.
+            ' Caches the new type so later walls with the same section can reuse it.
             If WallNumber > 0 AndAlso _
                     ZENLELIXWallSectionXRefrence(ZENLELIXWallFamilySymbolPointer(WallNumber)) > 0 Then
-                ZENLELIXWallFamilySymbol(ZENLELIXWallFamilySymbolPointer(WallNumber)) = wall.WallType
+                ZENLELIXWallFamilySymbol(ZENLELIXWallSectionXRefrence(ZENLELIXWallFamilySymbolPointer(WallNumber))) = wall.WallType
             End If
         Catch ex As Exception
             AddWarning(ex.Message, wall.Id.IntegerValue, "update wall type")

@@ -84,6 +84,7 @@ Public Class ImportUpdateTests
             Dim p = Enumerable.Range(1, .NumberRevitPointLoads).Single(Function(i) .RevitPointLoads(i).ID = load.Id.IntegerValue)
             .RevitPointLoads(p).Fz = -12
             .RevitPointLoads(p).LoadCaseName = "Live"
+            .RevitLineLoads(1).Fzj = .RevitLineLoads(1).Fzi ' now uniform
             .NumberRevitLines += 1
             ReDim Preserve .RevitLines(.NumberRevitLines), .LineObjectNo(.NumberRevitLines)
             .RevitLines(.NumberRevitLines) = ExrFrame("B3", 0, 5, 12, 20, 5, 12, "16 x 30", "", 0)
@@ -106,6 +107,7 @@ Public Class ImportUpdateTests
         Assert.Equal(ids.Where(Function(i) i <> w40.IntegerValue), ids.Where(Function(i) doc.GetElement(New ElementId(i)) IsNot Nothing))
         Assert.Equal(-12 * K, load.Force.Z, 3)
         Assert.Equal("Live", load.LoadCaseName)
+        Assert.NotEqual(0, OfClass(Of LineLoad)(doc).Single(Function(l) l.Id.IntegerValue = AutoDeskModel.RevitLineLoads(1).ID).Parameter(CType(-1015003, BuiltInParameter)).AsInteger())
         Assert.Contains(Instances(StructuralType.Beam), Function(b) CType(b.Location, LocationCurve).Curve.GetEndPoint(0).Y = 5)
         Assert.Contains("D+L", OfClass(Of LoadCombination)(doc).Select(Function(l) l.Name))
         Dim log = File.ReadAllText(Path.Combine(folder, "Tower.EXRlog"))
