@@ -487,7 +487,7 @@ Partial Module modImport
                             If framesToReplaceIds.ContainsKey(j) Then
                                 retmsg = "to replace " & framesToReplaceIds(j).ToString()
                             End If
-                            LogChange("Added Column", newRevitLines(j), retmsg)
+                            If newRevitLines(j) <> ElementId.InvalidElementId Then LogChange("Added Column", newRevitLines(j), retmsg)
                         End If
                     ElseIf frameLineType = LineType.Beam Or frameLineType = LineType.Brace Then
                         Dim tempList As New List(Of Integer)
@@ -497,7 +497,7 @@ Partial Module modImport
                         If framesToReplaceIds.ContainsKey(j) Then
                             retmsg = "to replace " & framesToReplaceIds(j).ToString()
                         End If
-                        LogChange(If(frameLineType = LineType.Beam, "Added Beam", "Added Brace"), newRevitLines(j), retmsg)
+                        If newRevitLines(j) <> ElementId.InvalidElementId Then LogChange(If(frameLineType = LineType.Beam, "Added Beam", "Added Brace"), newRevitLines(j), retmsg)
                         ' Beams and braces add 1 whatever AddOneZENLELIXFrameObject returned.
                         createdLines = createdLines + 1
                     End If

@@ -131,7 +131,7 @@ Partial Module modImport
             If FloorNumber > 0 Then
                 ' The new type is stored only when the section cross reference is positive. A
                 ' FloorNumber of zero or less stores nothing.
-                If (ZENLELIXFloorSectionXRefrence(ZENLELIXFloorFamilySymbolPointer(FloorNumber)) > 0) Then ZENLELIXFloorFamilySymbol(ZENLELIXFloorFamilySymbolPointer(FloorNumber)) = floor.FloorType
+                If (ZENLELIXFloorSectionXRefrence(ZENLELIXFloorFamilySymbolPointer(FloorNumber)) > 0) Then ZENLELIXFloorFamilySymbol(ZENLELIXFloorSectionXRefrence(ZENLELIXFloorFamilySymbolPointer(FloorNumber))) = floor.FloorType
             End If
 
             UpdateFloorDirectionThicknessAndSection = True
@@ -212,10 +212,10 @@ Partial Module modImport
                 If addNewWall Then
                     Try
                         newWallId = AddOneZENLELIXWall(AutoDeskModel.RevitWalls(i), AutoDeskModel.RevitArcs, i)
-                        Dim logMsg As String = ""
-                        If wallsToReplaceIds.ContainsKey(i) Then logMsg = "to replace " & wallsToReplaceIds(i).ToString
-                        LogChange("Added Wall", newWallId, logMsg)
                         If (newWallId <> ElementId.InvalidElementId) Then
+                            Dim logMsg As String = ""
+                            If wallsToReplaceIds.ContainsKey(i) Then logMsg = "to replace " & wallsToReplaceIds(i).ToString
+                            LogChange("Added Wall", newWallId, logMsg)
                             ' The map is changed in place, so the caller sees the new ids.
                             etabsWallsInRevit(i) = newWallId
                             noWallsAdded += 1
