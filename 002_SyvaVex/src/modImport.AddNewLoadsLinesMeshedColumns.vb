@@ -363,7 +363,7 @@ Partial Module modImport
                                                                          ZENLELIXAreaLoad.CurvePointz, zenlelixArcs, False, _
                                                                          elevation, notFlippedLines)
                 'Check flipped status of the area load plane versus the lines plane
-                If horizontal AndAlso (notFlipped <> notFlippedLines) Then vLoadZ = -vLoadZ
+                If horizontal AndAlso (notFlipped <> notFlippedLines) Then vLoadZ = -vLoadZ : ptLoad = New XYZ(ZENLELIXAreaLoad.LoadX, ZENLELIXAreaLoad.LoadY, vLoadZ)
 
                 ' Giving the same force vector at all three reference points makes the load
                 ' uniform.
