@@ -304,10 +304,9 @@ Partial Module modImport
                         End If
                     End If
                 Catch ex As Exception
-                    ' Any exception in the location check flags the wall for erasure instead of
-                    ' raising the outer warning.
-                    eraseIt = True
-                    Return Nothing
+                    ' Any exception in the location check is reported as a warning and the wall is
+                    ' kept.
+                    AddWarning(ex.Message, w.Id.IntegerValue, "Update Revit Wall location")
                 End Try
             End If
 

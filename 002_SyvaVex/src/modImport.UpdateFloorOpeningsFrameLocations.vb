@@ -87,11 +87,11 @@ Partial Module modImport
     Private Function UpdateOneFrameModel(ByVal anElement As FamilyInstance, ByRef moveIt As Boolean, ByRef replaceIt As Boolean, ByRef eraseIt As Boolean, ByRef displacement As XYZ) As List(Of Integer)
         Dim aModel As Autodesk.Revit.DB.Structure.AnalyticalModel = Nothing
 
-        ' An element whose analytical model cannot be read is flagged for deletion.
+        ' An element whose analytical model cannot be read is reported as a warning and kept.
         Try
             aModel = anElement.GetAnalyticalModel()
         Catch
-            eraseIt = True
+            AddWarning("Analytical model not available", anElement.Id.IntegerValue, "Update Revit Frame location")
             Return Nothing
         End Try
 
