@@ -416,7 +416,7 @@ Partial Module modImport
             Dim sameLocation As Boolean = CydeRenGeom.SameCurveLocation(etabsFrameCurve, StartPoint, EndPoint, arcNo, reversed, displacement)
             If (sameLocation) Then Return True
 
-            etabsFrameCurve = etabsFrameArcs(0)
+            etabsFrameCurve = etabsFrameCurves(0)
             Dim newDisplacement As New XYZ
             ' The second comparison against the offset points writes its displacement into a
             ' throwaway value, so the caller keeps the displacement from the comparison against
@@ -434,14 +434,14 @@ Partial Module modImport
     Public Sub MoveRevitFrames(frameToMoveIds As SortedDictionary(Of Integer, Integer), frameDisplacements As SortedDictionary(Of Integer, XYZ), movedFrames As List(Of ElementId), framesWontMove As SortedDictionary(Of Integer, Integer))
         If (frameToMoveIds Is Nothing OrElse frameToMoveIds.Count = 0) Then Exit Sub
         Dim tot As Integer = 0
-        Dim i As Integer = 1
+        Dim i As Integer = 0
         Dim n As Integer = frameToMoveIds.Count
         Dim sortedFrameIds As List(Of Integer) = New List(Of Integer)(frameToMoveIds.Keys)
         ' Element ids are processed in descending order.
         sortedFrameIds.Reverse()
 
         For Each frameId As Integer In sortedFrameIds
-            ' i is incremented before use, so the first frame is passed as 2. DoEvents runs every
+            ' i is incremented before use, so the first frame is passed as 1. DoEvents runs every
             ' 25 frames to keep the status window responsive.
             i += 1
             If (i Mod 25 = 0) Then System.Windows.Forms.Application.DoEvents()
