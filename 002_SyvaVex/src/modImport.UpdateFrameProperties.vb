@@ -398,13 +398,13 @@ Partial Module modImport
         Static _zallFree As List(Of Integer) = New List(Of Integer) From {0, 0, 0, 1, 1, 1}
         Static _zallFixed As List(Of Integer) = New List(Of Integer) From {0, 0, 0, 0, 1, 1}
 
-        ' Unless the file version is 3, any release list with a nonzero entry yields 0 and is
-        ' never classified further. An all-zero list, or any list in a version 3 file, is compared
+        ' Unless the file version is 3, an all-zero release list yields 0 (fixed). Any list with a
+        ' nonzero entry, or any list in a version 3 file, is compared
         ' with two fixed patterns: {0,0,0,1,1,1} gives 1, {0,0,0,0,1,1} gives 2, and anything else
-        ' gives 3. For example, an all-zero list matches neither pattern and gives 3, so it is
-        ' then written component by component. An empty list also reaches 3, and the component
-        ' writers then fail when indexing it.
-        If Not (EXRFileVersionNumber = 3) AndAlso Not someRel.All(Function(x) x = 0) Then
+        ' gives 3. For example, in a version 3 file an all-zero list matches neither pattern and
+        ' gives 3, so it is then written component by component. An empty list also reaches 3 in a
+        ' version 3 file, and the component writers then fail when indexing it.
+        If Not (EXRFileVersionNumber = 3) AndAlso someRel.All(Function(x) x = 0) Then
             Return 0
         ElseIf someRel.SequenceEqual(_zallFree) Then
             Return 1

@@ -94,6 +94,20 @@ Public Class ImportNewTests
         Assert.False(File.Exists(Path.Combine(folder, "Project1.EXRlog")))
     End Sub
 
+    ''' <summary>A version 4 file keeps a beam's release flags from slot 0: moments released at both ends is pinned.</summary>
+    <Fact>
+    Public Sub AVersion4BeamWithMomentsReleasedIsPinned()
+        FillExrModel()
+        AutoDeskModel.VersionNo = 4
+        AutoDeskModel.RevitLines(3).IR = {0, 0, 0, 3, 3, 3, 0, 0, 0, 0, 0, 0, 0}
+        WriteExr(exr)
+        Dim result As Result
+        Import(exr, result)
+
+        Dim model = Instances(StructuralType.Beam).Single().GetAnalyticalModel()
+        Assert.Equal({1, 1}, {model.Parameter(BuiltInParameter.STRUCTURAL_START_RELEASE_TYPE).AsInteger(), model.Parameter(BuiltInParameter.STRUCTURAL_END_RELEASE_TYPE).AsInteger()})
+    End Sub
+
     <Fact>
     Public Sub CancelInTheOpenDialogImportsNothing()
         Dim before = OfClass(Of Element)(doc).Count
