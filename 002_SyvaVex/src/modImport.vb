@@ -257,6 +257,10 @@ Partial Module modImport
             ReDim Preserve MappedBraces(NumberMappedBraces)
         Catch e As Exception
             MsgBox(e.Message)
+            ReDim Preserve MappedColumns(NumberMappedColumns)
+            ReDim Preserve MappedBeams(NumberMappedBeams)
+            ReDim Preserve MappedBraces(NumberMappedBraces)
+            Return False
         End Try
 
 
