@@ -32,6 +32,8 @@ Partial Module modImportNew
 
                 layers = New List(Of CompoundStructureLayer)(1)
                 layers.Add(layer)
+                cs.SetLayers(layers)
+                RevitFloorSymbol.SetCompoundStructure(cs)
 
                 Return True
             End If
@@ -306,7 +308,7 @@ Partial Module modImportNew
         For ZENLELIXFloorPtr As Integer = 1 To AutoDeskModel.NumberRevitFloors
             Try
                 Dim Label As String
-                Dim s As String = AutoDeskModel.RevitFloors(ZENLELIXFloorPtr).Section.Parameters(1).SValue
+                Dim s As String = If(AutoDeskModel.RevitFloors(ZENLELIXFloorPtr).Section.NumberParameters >= 1, AutoDeskModel.RevitFloors(ZENLELIXFloorPtr).Section.Parameters(1).SValue, "")
                 Dim bName As String = AutoDeskModel.RevitFloors(ZENLELIXFloorPtr).Section.Name
                 Label = If(String.IsNullOrEmpty(s), bName, s)
 
