@@ -246,11 +246,10 @@ Partial Module modImportNew
 
         XMLMainElementAdd("Add-New-PointLoad", "12", 0, Nothing, Nothing)
 
-        ' One Try wraps the whole loop, so the first failing point load ends the import of all
-        ' later point loads. Line loads and combos catch per item instead.
-        Try
-
-            For i As Integer = 1 To NumberPointLoads
+        ' The Try sits inside the loop, so one failing point load is logged and the rest still
+        ' get created, as with line loads and combos.
+        For i As Integer = 1 To NumberPointLoads
+            Try
 
                 StatusForm.lbl.Text = "Adding Point Load...(" & Trim(Str(i)) & "/" & Trim(Str(NumberPointLoads)) & ")"
                 StatusForm.Refresh()
@@ -278,10 +277,10 @@ Partial Module modImportNew
                     End If
 
                 End With
-            Next
-        Catch ex As Exception
-            AddWarning(ex.Message, 0, "add new point load")
-        End Try
+            Catch ex As Exception
+                AddWarning(ex.Message, 0, "add new point load")
+            End Try
+        Next
 
     End Sub
 
@@ -391,8 +390,8 @@ Partial Module modImportNew
 
                     lcRevitCases.Clear()
                     If .NumberLoadCases > 0 Then
-                        ' lcFac has one slot per listed case, but only matched cases fill it. If 1
-                        ' of 3 cases is missing, slots 0 and 1 get factors and slot 2 stays 0.
+                        ' lcFac starts with one slot per listed case and is trimmed below so it
+                        ' holds only the factors of matched cases.
                         ReDim lcFac(.NumberLoadCases - 1)
                     Else
                         ReDim lcFac(0)
@@ -409,6 +408,7 @@ Partial Module modImportNew
                             lcFac(ClCt) = .Factors(j)
                         End If
                     Next
+                    ReDim Preserve lcFac(ClCt)
 
                     ' Str puts a leading space before non-negative numbers, so the third combo
                     ' gets the usage name "ZENLELIX- 3". This name is not trimmed, unlike the
