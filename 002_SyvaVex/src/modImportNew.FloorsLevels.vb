@@ -104,6 +104,7 @@ Partial Module modImportNew
             End If
             Return FO.Id
         Catch ex As Exception
+            AddWarning(ex.Message, 0, "add new floor opening")
             Return ElementId.InvalidElementId
         End Try
     End Function
