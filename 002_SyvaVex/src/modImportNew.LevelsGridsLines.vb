@@ -73,7 +73,8 @@ Partial Module modImportNew
                     ElevSortedLevels(elevKey) = appLevelsMap(nLevelName)
                     revitNameSorted.Item(nLevelName) = appLevelsMap(nLevelName).Name
                     zenlelixNameSorted.Item(nLevelName) = nLevelName
-                ElseIf levelsDictionary.ContainsKey(nNewElev) Then
+                ElseIf levelsDictionary.ContainsKey(nNewElev) AndAlso _
+                       Not levelsMap.ContainsKey(levelsDictionary(nNewElev).Name) Then
                     lvl = levelsDictionary(nNewElev)
                     ElevSortedLevels(nNewElev) = lvl
                     revitNameSorted.Item(nLevelName) = lvl.Name
