@@ -452,6 +452,7 @@ Partial Module modImportNew
             End If
             lNum += 1
         End While
+        F.Close()
         ' Returns Nothing instead of an empty array, so callers need only test for Nothing.
         Return If(geomTypes.Count = 0, Nothing, geomTypes.ToArray)
 
