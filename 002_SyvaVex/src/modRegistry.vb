@@ -106,6 +106,10 @@ Module modRegistry
             ' needed byte count. That count includes the terminating null, hence Size - 1 when
             ' trimming.
             Ret = RegQueryValueEx(Keyhand, "", 0, REG_SZ, "", Size)
+            If Size = 0 Then
+                RegCloseKey(Keyhand)
+                Exit Function
+            End If
             sClsid = Space(Size)
             Ret = RegQueryValueEx(Keyhand, "", 0, REG_SZ, sClsid, Size)
             sClsid = Left(sClsid, Size - 1)
@@ -129,6 +133,10 @@ Module modRegistry
             ' have.
             Size = 0
             Ret = RegQueryValueEx(Keyhand, "", 0, REG_SZ, "", Size)
+            If Size = 0 Then
+                RegCloseKey(Keyhand)
+                Exit Function
+            End If
             spath = Space(Size)
             Ret = RegQueryValueEx(Keyhand, "", 0, REG_SZ, spath, Size)
             spath = Left(spath, Size - 1)
@@ -165,9 +173,9 @@ Module modRegistry
         If result <> ERROR_SUCCESS Then Exit Function
 
         If retval = REG_CREATED_NEW_KEY Then
-            RegistryCreateNewKey = REG_OPENED_EXISTING_KEY
-        Else
             RegistryCreateNewKey = REG_CREATED_NEW_KEY
+        Else
+            RegistryCreateNewKey = REG_OPENED_EXISTING_KEY
         End If
         RegCloseKey(keyhand2)
 
@@ -198,7 +206,10 @@ Module modRegistry
 
             ' Only string values are returned; any other type yields False and leaves value
             ' untouched.
-            If datatype <> REG_SZ Then Exit Function
+            If datatype <> REG_SZ Then
+                RegCloseKey(keyhand)
+                Exit Function
+            End If
 
             ' Cuts at the first null. With no null, startpos ends at 513 and all 512 characters
             ' are kept.
@@ -226,7 +237,7 @@ Module modRegistry
         result = RegOpenKeyEx(rootkey, ekey, 0, KEY_ALL_ACCESS, keyhand)
         If result <> ERROR_SUCCESS Then Exit Function
 
-        result = RegSetValueEx(keyhand, vname, 0, REG_SZ, value, Len(value))
+        result = RegSetValueEx(keyhand, vname, 0, REG_SZ, value, Len(value) + 1)
         If result = ERROR_SUCCESS Then RegistryEditValue = True
 
         RegCloseKey(keyhand)
