@@ -581,6 +581,7 @@ Module modVer1
 
         Dim s As strString
         s.textValue = ""
+        Ver1AutoDeskModel.VersionNo = VersionNo
 
         ' The leading version number is not read here, so fn must already sit just past it. This
         ' test uses AutoDeskModel.VersionNo, not the VersionNo argument or
@@ -588,6 +589,8 @@ Module modVer1
         ' When it is 2, a version string in strString comes before the flags.
         If AutoDeskModel.VersionNo = 2 Then
             FileGet(fn, s)
+            Ver1AutoDeskModel.Version = s.textValue
+        Else
             Ver1AutoDeskModel.Version = s.textValue
         End If
         FileGet(fn, Ver1AutoDeskModel.ModelAvailable)
@@ -597,6 +600,9 @@ Module modVer1
         If AutoDeskModel.VersionNo = 2 Then
             FileGet(fn, Ver1AutoDeskModel.IsUpdatingETABSModel)
             FileGet(fn, Ver1AutoDeskModel.SelectedObjectOnly)
+        Else
+            Ver1AutoDeskModel.IsUpdatingETABSModel = 0
+            Ver1AutoDeskModel.SelectedObjectOnly = 0
         End If
         FileGet(fn, Ver1AutoDeskModel.NumberRevitLevels)
         FileGet(fn, Ver1AutoDeskModel.NumberRevitLines)
@@ -979,6 +985,7 @@ Module modVer1
 
             With AutoDeskModel.RevitLines(i)
 
+                .ID = Ver1AutoDeskModel.RevitLines(i).ID
                 .Name = Ver1AutoDeskModel.RevitLines(i).Name
                 .x1 = Ver1AutoDeskModel.RevitLines(i).x1
                 .x2 = Ver1AutoDeskModel.RevitLines(i).x2
@@ -1405,7 +1412,6 @@ Module modVer1
 
         Next i
 
-        Sec.Parameters = Ver1Sec.Parameters
         Sec.MatNo = Ver1Sec.MatNo
         Sec.NumberLayers = Ver1Sec.NumberLayers
         ' Clone is called on both layer arrays, so neither may be Nothing in the source section.
