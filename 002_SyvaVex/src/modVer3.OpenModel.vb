@@ -44,7 +44,7 @@ Partial Module modVer3
         ' whether the version 5 tail is read.
         FileGet(fn, AutoDeskModel.VersionNo)
         '   This is a bug fix:
-        If (AutoDeskModel.VersionNo < 0) Then
+        If (AutoDeskModel.VersionNo <= 0) Then
             Return False
         ElseIf (AutoDeskModel.VersionNo = 1) Or (AutoDeskModel.VersionNo = 2) Then
             MsgBox("This .EXR file was created by an older version of ETABS or CydeRen, and is not compatible with the present version of these programs. Please export a new .EXR file from the current version of ETABS or CydeRen.")

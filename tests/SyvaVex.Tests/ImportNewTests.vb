@@ -78,6 +78,7 @@ Public Class ImportNewTests
     End Sub
 
     <Theory>
+    <InlineData(0, Nothing)>
     <InlineData(2, "older version")>
     <InlineData(6, "newer version")>
     Public Sub RejectsVersionsItCannotRead(ByVal version As Integer, ByVal said As String)
@@ -89,7 +90,7 @@ Public Class ImportNewTests
         Dim texts = Import(exr, result)
 
         Assert.Equal(Result.Failed, result)
-        Assert.Contains(said, Assert.Single(texts))
+        If said Is Nothing Then Assert.Empty(texts) Else Assert.Contains(said, Assert.Single(texts))
         Assert.Equal(before, OfClass(Of Element)(doc).Count)
         Assert.False(File.Exists(Path.Combine(folder, "Project1.EXRlog")))
     End Sub
