@@ -352,6 +352,9 @@ Partial Module modVer3
         Private ReadOnly Property IncludedAngle() As Double
             Get
                 Dim theta As Double = Me.EndAngle
+                If theta < 0 Then
+                    theta += 2 * Math.PI
+                End If
                 Return theta
             End Get
         End Property

@@ -109,6 +109,14 @@ Public Class ImportNewTests
         Assert.Equal({1, 1}, {model.Parameter(BuiltInParameter.STRUCTURAL_START_RELEASE_TYPE).AsInteger(), model.Parameter(BuiltInParameter.STRUCTURAL_END_RELEASE_TYPE).AsInteger()})
     End Sub
 
+    ''' <summary>A curved wall or beam is built through its arc's middle point.</summary>
+    <Fact>
+    Public Sub AnArcOfThreeQuartersHasItsMiddleOnTheArc()
+        Dim arc As New rvtArcs With {.radius = 1, .startPtX = 1, .endPtY = -1, .normalZ = 1}
+        Assert.Equal(-Math.Sqrt(0.5), arc.IntermediatePoint.X, 9)
+        Assert.Equal(Math.Sqrt(0.5), arc.IntermediatePoint.Y, 9)
+    End Sub
+
     <Fact>
     Public Sub CancelInTheOpenDialogImportsNothing()
         Dim before = OfClass(Of Element)(doc).Count
