@@ -38,6 +38,7 @@ Module General
         ' = 560.
         x.Left = (Screen.PrimaryScreen.WorkingArea.Width - x.Width) / 2
         x.Top = (Screen.PrimaryScreen.WorkingArea.Height - x.Height) / 2
+        If Not KeepInvisible Then x.Visible = True
     End Sub
 
     Public Function LoadDLL(ByVal DLL As String, ByRef hDLL As Integer, Optional ByVal bSilent As Boolean = False) As Boolean
