@@ -20,6 +20,15 @@ Public Class ExportTests
     <Fact>
     Public Sub Class5ExportsTheWholeModelToUpdate()
         Dim app = ExportModel.NewProject()
+        ' A footing placed on a line has no analytical point, so it is left out. A floor whose
+        ' second edge is drawn backwards goes out in the order its outline is walked.
+        Dim c = ExportModel.Doc.Create, level = OfClass(Of Autodesk.Revit.DB.Level)(ExportModel.Doc).Last()
+        c.NewFamilyInstance(Autodesk.Revit.DB.Line.CreateBound(ExportModel.P(40, 0, 0), ExportModel.P(45, 0, 0)), OfClass(Of Autodesk.Revit.DB.FamilySymbol)(ExportModel.Doc).Single(Function(s) s.Name = "72 x 48 x 18"), level, Autodesk.Revit.DB.Structure.StructuralType.Footing)
+        Dim edges As New Autodesk.Revit.DB.CurveArray
+        For Each e In {({0, 0, 20, 0}), ({20, 10, 20, 0}), ({20, 10, 0, 10}), ({0, 10, 0, 0})}
+            edges.Append(Autodesk.Revit.DB.Line.CreateBound(ExportModel.P(e(0), e(1), 36), ExportModel.P(e(2), e(3), 36)))
+        Next
+        c.NewFloor(edges, OfClass(Of Autodesk.Revit.DB.FloorType)(ExportModel.Doc).Single(), level, True, Autodesk.Revit.DB.XYZ.BasisZ)
         Assert.Equal(Result.Succeeded, ExportModel.RunExport(app, True, False, Exr))
         Assert.True(File.Exists(Beside(".EXRlog")) AndAlso File.Exists(Beside(".xml")))
         Assert.True(modImport.ReadEXRFile(Exr))
@@ -27,7 +36,7 @@ Public Class ExportTests
             Assert.Equal({3, -1, -1, -1, 0}, {.VersionNo, .ModelAvailable, .IsRevitModelAvailable, .IsUpdatingETABSModel, .SelectedObjectOnly})
             Assert.Equal("2015.0", .Version)
             ' Three levels and the header slot (display unit, title, version) after the first.
-            Assert.Equal({4, 6, 2, 2, 4, 2, 2, 2, 2, 2, 2, 2}, {.NumberRevitLevels, .NumberRevitLines, .NumberRevitWalls, .NumberRevitGrids, .NumberRevitFloors, .NumberRevitFootings,
+            Assert.Equal({4, 6, 2, 2, 5, 2, 2, 2, 2, 2, 2, 2}, {.NumberRevitLevels, .NumberRevitLines, .NumberRevitWalls, .NumberRevitGrids, .NumberRevitFloors, .NumberRevitFootings,
                                                               .NumberRevitMaterials, .NumberRevitLoadCases, .NumberRevitLoadCombos, .NumberRevitPointLoads, .NumberRevitLineLoads, .NumberRevitAreaLoads})
             Assert.Equal({"Level 1", "Tower", "Level 2", "Level 3"}, .RevitLevels.Skip(1).Select(Function(l) l.Name))
             Assert.Equal("2015.0", .RevitLevels(2).GUIDS.RevitGUID)
@@ -47,6 +56,7 @@ Public Class ExportTests
             Assert.Equal(0.5, .RevitFloors(2).Thickness)
             Assert.Equal({0.0, 30, 30, 30, 30}, .RevitWalls(1).X)
             Assert.Equal({0.0, 2, 4, 4, 2, 0}, .RevitFloors(3).X)
+            Assert.Equal({0.0, 0, 0, 0, 10, 10, 10, 10, 0}, .RevitFloors.Single(Function(f) f.z IsNot Nothing AndAlso f.z(1) = 36).Areas(1).Pty)
             Assert.Equal({"1.2D+1.6L", "Dead", "Live"}, {.RevitLoadCombos(1).Name, .RevitLoadCombos(1).LoadCases(1), .RevitLoadCombos(1).LoadCases(2)})
             Assert.Equal(CInt(Autodesk.Revit.DB.BuiltInCategory.OST_Floors), .RevitLoadCases(2).Category)
             ' Forces leave in kip and ft: kip, kip-ft, kip/ft and kip/ft².
