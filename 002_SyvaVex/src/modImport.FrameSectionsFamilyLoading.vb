@@ -78,7 +78,7 @@ Partial Module modImport
         End If
         'Call the function that searches all family instances in the current project and returns the desired Family Symbol
         'if no instances exist of it return Nothing
-        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, 1)
+        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, LineType.Column)
         If NewFamilySymbol IsNot Nothing Then
             col.Symbol = NewFamilySymbol 'Change the column section type
             If logIt Then modLogFile.LogChange("Changed Column section", col.Id, "from " + OldTypeName + " to " + ZENLELIXSectionName)
@@ -122,7 +122,7 @@ Partial Module modImport
 
         'Call the function that searches all family instances in the current project and returns the desired Family Symbol
         'if no instances exist of it return Nothing
-        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, StructuralType.Brace)
+        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, LineType.Beam)
         If NewFamilySymbol IsNot Nothing Then
             beam.Symbol = NewFamilySymbol 'Change the beam section type
             If logIt Then modLogFile.LogChange("Changed Beam section", beam.Id, "from " + OldTypeName + " to " + ZENLELIXSectionName)
@@ -163,7 +163,7 @@ Partial Module modImport
         End If
         'Call the function that searches all family instances in the current project and returns the desired Family Symbol
         'if no instances exist of it return Nothing
-        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, StructuralType.Column)
+        NewFamilySymbol = FindIfSectionExistsInProject(namePair.fName, namePair.tName, LineType.Brace)
         If NewFamilySymbol IsNot Nothing Then
             brace.Symbol = NewFamilySymbol 'Change the beam section type
             If logIt Then modLogFile.LogChange("Changed Brace section", brace.Id, "from " + OldTypeName + " to " + ZENLELIXSectionName)

@@ -296,14 +296,14 @@ Partial Module modImportNew
                 ' The lookup order is: an existing project type, then a family loaded from file
                 ' and searched again, then a created section when the source has parameters. The
                 ' lookup code is 1 for columns, 2 for beams and 3 for braces.
-                famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, 1)
+                famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, LineType.Column)
                 If famSymbol Is Nothing Then
                     If Not LoadFamilyNameForColumn(combi.fName, combi.tName) Then
                         ' No warning is logged for parametric sections, because those are created
                         ' on the next line.
                         If zenlelixSecItemValue.NumberParameters = 0 Then AddWarning("'" & sectionName & "' unavailable in the Revit Structure project", 0, " add Revit Structure families for ZenleLix column section names")
                     Else
-                        famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, 1)
+                        famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, LineType.Column)
                     End If
                 End If
                 If famSymbol Is Nothing AndAlso zenlelixSecItemValue.NumberParameters > 0 Then famSymbol = AddConcreteSection(zenlelixSecItemValue, 1)
@@ -334,12 +334,12 @@ Partial Module modImportNew
                     AddWarning("", 0, "Replacing unavailable '" & sectionName & "' with default beam type '" & valuesNames(0) & "'")
                     Continue For
                 End If
-                famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, 2)
+                famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, LineType.Beam)
                 If famSymbol Is Nothing Then
                     If Not LoadFamilyNameForBeam(combi.fName, combi.tName) Then
                         If zenlelixSecItemValue.NumberParameters = 0 Then AddWarning("'" & sectionName & " unavailable in the Revit Structure project", 0, " add Revit Structure families for ZenleLix beam section names")
                     Else
-                        famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, 2)
+                        famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, LineType.Beam)
                     End If
                 End If
                 If famSymbol Is Nothing AndAlso zenlelixSecItemValue.NumberParameters > 0 Then famSymbol = AddConcreteSection(zenlelixSecItemValue, 2)
@@ -366,12 +366,12 @@ Partial Module modImportNew
                     AddWarning("", 0, " Replacing unavailable '" & sectionName & "' with default brace type '" & valuesNames(0) & "'")
                     Continue For
                 End If
-                famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, 3)
+                famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, LineType.Brace)
                 If famSymbol Is Nothing Then
                     If Not LoadFamilyNameForBeam(combi.fName, combi.tName) Then
                         If zenlelixSecItemValue.NumberParameters = 0 Then AddWarning("'" & sectionName & " unavailable in the Revit Structure project", 0, " add Revit Structure families for ZenleLix brace section names")
                     Else
-                        famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, 3)
+                        famSymbol = FindIfSectionExistsInProject(combi.fName, combi.tName, LineType.Brace)
                     End If
                 End If
                 If famSymbol Is Nothing AndAlso zenlelixSecItemValue.NumberParameters > 0 Then famSymbol = AddConcreteSection(zenlelixSecItemValue, 2)

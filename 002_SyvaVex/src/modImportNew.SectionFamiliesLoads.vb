@@ -15,7 +15,7 @@ Partial Module modImportNew
 
         Dim cateID As BuiltInCategory
 
-        If lt = 1 Then
+        If lt = LineType.Column Then
             cateID = BuiltInCategory.OST_StructuralColumns
         Else
             cateID = BuiltInCategory.OST_StructuralFraming
