@@ -55,14 +55,14 @@ Public Class frmObjectMapping
         For i = 1 To lstETABS.Items.Count
             s = False
             For i1 = 1 To IndexAmount
-                If CStr(lstETABS.Items(i - 1).ToString) = SecArray(i1) Then
+                If lstETABS.Items(i - 1).ToString = SecArray(i1) Then
                     s = True
                     Exit For
                 End If
             Next i1
             If s = False Then
                 IndexAmount = IndexAmount + 1
-                SecArray(IndexAmount) = CStr(lstETABS.Items(i - 1).ToString)
+                SecArray(IndexAmount) = lstETABS.Items(i - 1).ToString
             End If
         Next i
         FindDifferentSections = IndexAmount
