@@ -20,27 +20,15 @@ Partial Module modImport
         Dim lineTypeParam As Parameter = aLineLoad.Parameter(CType(-1015083, BuiltInParameter))
         If lineTypeParam IsNot Nothing Then CISLine = lineTypeParam.AsString
         Dim changesDesign As Boolean = False
+        ' Components whose absolute value is at or below this count as zero.
+        Dim smallNumber As Double = 6.852177964766101E-07
         If ImportDesigns Then
-            ' Components whose absolute value is at or below this count as zero.
-            Dim smallNumber As Double = 6.852177964766101E-07
             Dim forcesX As [Boolean] = [Math].Abs(aLineLoad.Force1.X) > smallNumber Or [Math].Abs(aLineLoad.Force2.X) > smallNumber
             Dim forcesY As [Boolean] = [Math].Abs(aLineLoad.Force1.Y) > smallNumber Or [Math].Abs(aLineLoad.Force2.Y) > smallNumber
             Dim forcesZ As [Boolean] = [Math].Abs(aLineLoad.Force1.Z) > smallNumber Or [Math].Abs(aLineLoad.Force2.Z) > smallNumber
-            Dim forcesXsame As [Boolean] = [Math].Abs(aLineLoad.Force1.X - aLineLoad.Force2.X) < smallNumber
-            Dim forcesYsame As [Boolean] = [Math].Abs(aLineLoad.Force1.Y - aLineLoad.Force2.Y) < smallNumber
-            Dim forcesZsame As [Boolean] = [Math].Abs(aLineLoad.Force1.Z - aLineLoad.Force2.Z) < smallNumber
             Dim momentsX As [Boolean] = [Math].Abs(aLineLoad.Moment1.X) > smallNumber Or [Math].Abs(aLineLoad.Moment2.X) > smallNumber
             Dim momentsY As [Boolean] = [Math].Abs(aLineLoad.Moment1.Y) > smallNumber Or [Math].Abs(aLineLoad.Moment2.Y) > smallNumber
             Dim momentsZ As [Boolean] = [Math].Abs(aLineLoad.Moment1.Z) > smallNumber Or [Math].Abs(aLineLoad.Moment2.Z) > smallNumber
-
-            Dim momentsXsame As [Boolean] = [Math].Abs(aLineLoad.Moment1.X - aLineLoad.Moment2.X) < smallNumber
-            Dim momentsYsame As [Boolean] = [Math].Abs(aLineLoad.Moment1.Y - aLineLoad.Moment2.Y) < smallNumber
-            Dim momentsZsame As [Boolean] = [Math].Abs(aLineLoad.Moment1.Z - aLineLoad.Moment2.Z) < smallNumber
-            Dim sameAtAllPoints = forcesXsame And forcesYsame And forcesZsame And _
-                                  momentsXsame And momentsYsame And momentsZsame
-            ' True only when both ends already carry equal values. It is replaced below by the same
-            ' test on the imported values before the uniform flag is set again.
-            changesDesign = sameAtAllPoints
 
             ' A direction counts as erased when the load has no component in it, or the model
             ' reports that component erased. The load is erased only when all six directions count
@@ -179,10 +167,9 @@ Partial Module modImport
                 RevitDBUtils.SetDoubleParameter(aLineLoad, BuiltInParameter.LOAD_LINEAR_MOMENT_MZ2,
                                                 If(switchEnds, Mzi, Mzj), 0.01, changedMomentEndZ)
                 ' Uniform only when the imported values are equal at both ends.
-                Dim sameTol As Double = 6.852177964766101E-07
-                changesDesign = [Math].Abs(Fxi - Fxj) < sameTol And [Math].Abs(Fyi - Fyj) < sameTol And _
-                                [Math].Abs(Fzi - Fzj) < sameTol And [Math].Abs(Mxi - Mxj) < sameTol And _
-                                [Math].Abs(Myi - Myj) < sameTol And [Math].Abs(Mzi - Mzj) < sameTol
+                changesDesign = [Math].Abs(Fxi - Fxj) < smallNumber And [Math].Abs(Fyi - Fyj) < smallNumber And _
+                                [Math].Abs(Fzi - Fzj) < smallNumber And [Math].Abs(Mxi - Mxj) < smallNumber And _
+                                [Math].Abs(Myi - Myj) < smallNumber And [Math].Abs(Mzi - Mzj) < smallNumber
                 If changesDesign Then _
                     RevitDBUtils.SetIntegerParameter(aLineLoad, CType(-1015003, BuiltInParameter),
                                                      changesDesign, changedUniform)
