@@ -589,10 +589,8 @@ Module modVer1
         ' When it is 2, a version string in strString comes before the flags.
         If AutoDeskModel.VersionNo = 2 Then
             FileGet(fn, s)
-            Ver1AutoDeskModel.Version = s.textValue
-        Else
-            Ver1AutoDeskModel.Version = s.textValue
         End If
+        Ver1AutoDeskModel.Version = s.textValue
         FileGet(fn, Ver1AutoDeskModel.ModelAvailable)
         FileGet(fn, Ver1AutoDeskModel.IsRevitModelAvailable)
         ' These two flags are part of the layout only when AutoDeskModel.VersionNo is 2.
