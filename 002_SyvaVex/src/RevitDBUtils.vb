@@ -172,7 +172,7 @@ Public Module RevitDBUtils
         Next
         ' Both keys are present by this point because of the Contains checks above, so Item cannot
         ' throw.
-        If Not count.Item("="c) = 1 And Not count.Item("'"c) = 4 Then
+        If Not count.Item("="c) = 1 Or Not count.Item("'"c) = 4 Then
             lineIgnored = True
             Return False 'count does not fit line assignment format
         End If
