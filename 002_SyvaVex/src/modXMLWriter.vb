@@ -65,7 +65,9 @@ Module modXMLWriter
                 ' Attributes are written as child elements, not XML attributes, in the key order
                 ' of the sorted dictionary.
                 For Each kvp As KeyValuePair(Of String, String) In sXMLMainElement.Attributes
-                    wWriter.WriteElementString(GetXMLFriendlyName(kvp.Key), GetXMLFriendlyText(kvp.Value))
+                    wWriter.WriteStartElement(GetXMLFriendlyName(kvp.Key))
+                    wWriter.WriteRaw(GetXMLFriendlyText(kvp.Value))
+                    wWriter.WriteEndElement()
                 Next
 
                 For Each rChildNode As strXMLChildNode In sXMLMainElement.ChildNodes
@@ -75,7 +77,7 @@ Module modXMLWriter
                 Next
 
                 ' An empty section value is written as "0".
-                If sXMLMainElement.Value <> "" Then wWriter.WriteValue(GetXMLFriendlyText(sXMLMainElement.Value)) Else wWriter.WriteValue(GetXMLFriendlyText("0"))
+                If sXMLMainElement.Value <> "" Then wWriter.WriteRaw(GetXMLFriendlyText(sXMLMainElement.Value)) Else wWriter.WriteRaw(GetXMLFriendlyText("0"))
 
 
                 wWriter.WriteEndElement()
@@ -102,7 +104,9 @@ Module modXMLWriter
             With node
                 wWriter.WriteStartElement(GetXMLFriendlyName(.Name))
 
-                wWriter.WriteElementString(.nature, GetXMLFriendlyText(.msg))
+                wWriter.WriteStartElement(.nature)
+                wWriter.WriteRaw(GetXMLFriendlyText(.msg))
+                wWriter.WriteEndElement()
 
                 If .RevitElementID.Count > 0 Then
                     Dim eIds As String = ""
@@ -116,7 +120,9 @@ Module modXMLWriter
                             eIds += CStr(eId)
                         End If
                     Next
-                    wWriter.WriteElementString(GetXMLFriendlyName("Element-List"), GetXMLFriendlyText(eIds))
+                    wWriter.WriteStartElement(GetXMLFriendlyName("Element-List"))
+                    wWriter.WriteRaw(GetXMLFriendlyText(eIds))
+                    wWriter.WriteEndElement()
                 End If
 
                 wWriter.WriteEndElement()

@@ -146,4 +146,30 @@ Public Class ImportNewTests
         Assert.Equal(Result.Succeeded, result)
         Assert.Equal("W14X30", Instances(StructuralType.Beam).Single().Symbol.Name)
     End Sub
+    ''' <summary>The XML report keeps a warning's text as the log has it.</summary>
+    <Fact>
+    Public Sub TheReportKeepsAWarningsText()
+        FillExrModel()
+        AutoDeskModel.RevitLines(3).Section.Name = "B&W <1>"
+        WriteExr(exr)
+        Dim result As Result
+        Import(exr, result)
+
+        Dim issue = Xml.Linq.XDocument.Load(Path.Combine(folder, "Project1.xml")).Descendants("Issue").Single()
+        Assert.StartsWith("Replacing unavailable 'B&W <1>' with", issue.Value)
+    End Sub
+
+    ''' <summary>A mapping line out of form is reported and skipped, and the lines after it are read.</summary>
+    <Fact>
+    Public Sub AMappingLineOutOfFormIsSkipped()
+        Dim map = Path.Combine(Path.GetDirectoryName(GetType(Class5).Assembly.Location), "CydeRen Family Name Mapping.txt")
+        File.WriteAllLines(map, {"CydeRen Family Name Mapping File Internal version 1.0", "'Poteau = Column", "'Poutre' = 'Beam'"})
+        Try
+            Dim texts = Answering(Sub() InitializeInternationalToEnglishFamilyAndParameterDictionary(), Nothing)
+            Assert.Contains("'Poteau = Column", Assert.Single(texts))
+            Assert.Equal("Beam", InternationalToEnglishFamilyAndParameterDictionary("Poutre"))
+        Finally
+            File.Delete(map)
+        End Try
+    End Sub
 End Class
