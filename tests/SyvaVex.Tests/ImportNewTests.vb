@@ -146,6 +146,7 @@ Public Class ImportNewTests
         Assert.Equal(Result.Succeeded, result)
         Assert.Equal("W14X30", Instances(StructuralType.Beam).Single().Symbol.Name)
     End Sub
+
     ''' <summary>The XML report keeps a warning's text as the log has it.</summary>
     <Fact>
     Public Sub TheReportKeepsAWarningsText()
